@@ -1,0 +1,16 @@
+# make build: the Win32 stand-in and every project; make test: build, then run every test under Mono.
+# Mono needs a display (Xvfb :99, DISPLAY=:99); the Win32 stand-in is reached through MONO_CONFIG.
+SHELL := /bin/bash
+.SHELLFLAGS := -o pipefail -ec
+export MONO_IOMAP := all
+XUNIT := $(HOME)/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
+TESTS := tests/VbTests/bin/Debug/net48/VbTests.dll
+
+build:
+	dotnet build NumberInCircle.sln
+
+test: build
+	mono $(XUNIT) $(TESTS) -noshadow -parallel none | tee bin/xunit.log
+	awk '/Total:/ {gsub(",", ""); t += $$3; e += $$5; f += $$7; s += $$9} END {print t - e - f - s " passed, " e + f " failed, " s " skipped"}' bin/xunit.log
+
+.PHONY: build test
