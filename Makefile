@@ -3,10 +3,12 @@
 SHELL := /bin/bash
 .SHELLFLAGS := -o pipefail -ec
 export MONO_IOMAP := all
+export MONO_CONFIG := $(CURDIR)/stubs/Win32/bin/mono.config
 XUNIT := $(HOME)/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 TESTS := tests/VbTests/bin/Debug/net48/VbTests.dll
 
 build:
+	$(MAKE) -C stubs/Win32
 	dotnet build NumberInCircle.sln
 
 test: build
