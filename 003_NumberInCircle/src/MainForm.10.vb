@@ -245,6 +245,65 @@ Partial Public Class MainForm
         Catch ex As Exception
         End Try
     End Sub
+
+    ''' <summary>
+    ''' 获取要跳转到的脚注/尾注正文
+    ''' </summary>
+    ''' <param name="rng">插入点处的一个字符</param>
+    ''' <returns>该字符处引用标记所属注释的正文，没有时返回Nothing</returns>
+    ''' <remarks>带圈的引用标记包在域中，故在整个域中查找引用标记</remarks>
+    Private Function GetRang4Jump(ByVal rng As Word.Range) As Word.Range
+        Dim aWdRng As Word.Range = rng.Duplicate
+        ' The drawn circle follows the field of its mark, so on the circle the probe takes the
+        ' character before it.
+        If aWdRng.InlineShapes.Count <> 0 Then
+            aWdRng.MoveStart(Word.WdUnits.wdCharacter, -1)
+            aWdRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+        End If
+        Dim fldRng As Word.Range = GetFieldRng4mInnerRng(aWdRng.Duplicate)
+        If Not IsNothing(fldRng) Then aWdRng = fldRng
+        If aWdRng.Footnotes.Count <> 0 Then Return aWdRng.Footnotes.Item(1).Range
+        If aWdRng.Endnotes.Count <> 0 Then Return aWdRng.Endnotes.Item(1).Range
+        Return Nothing
+    End Function
+#End Region
+
+#Region "0.2.6 判断选定内容所在的位置"
+    ''' <summary>
+    ''' 选定内容是否在脚注正文中
+    ''' </summary>
+    Private Function IsSelInFootnoteText() As Boolean
+        Return wdObj.Selection.StoryType = Word.WdStoryType.wdFootnotesStory
+    End Function
+
+    ''' <summary>
+    ''' 选定内容是否在尾注正文中
+    ''' </summary>
+    Private Function IsSelInEndnoteText() As Boolean
+        Return wdObj.Selection.StoryType = Word.WdStoryType.wdEndnotesStory
+    End Function
+
+    ''' <summary>
+    ''' 选定内容处不能插入脚注：脚注只能从正文或脚注正文（移到其引用标记之后）插入
+    ''' </summary>
+    Private Function IsSelNot4FootNote() As Boolean
+        Select Case wdObj.Selection.StoryType
+            Case Word.WdStoryType.wdMainTextStory, Word.WdStoryType.wdFootnotesStory
+                Return False
+        End Select
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' 选定内容处不能插入尾注：尾注只能从正文或尾注正文（移到其引用标记之后）插入
+    ''' </summary>
+    Private Function IsSelNot4EndNote() As Boolean
+        Select Case wdObj.Selection.StoryType
+            Case Word.WdStoryType.wdMainTextStory, Word.WdStoryType.wdEndnotesStory
+                Return False
+        End Select
+        Return True
+    End Function
 #End Region
 
 #Region "0.2.3 切换显示/隐藏域代码"

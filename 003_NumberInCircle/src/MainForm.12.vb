@@ -138,17 +138,6 @@ Partial Public Class MainForm
         wdObj.StatusBar = action & " " & CInt(100 * prgs / max) & "%"
         prgs += 1
     End Sub
-    ''' <summary>
-    ''' params must hold at least three items. The user-defined variant also reads a fourth.
-    ''' </summary>
-    Private Sub SortRefsRegular(ByVal params As Object)
-        SortRefs2(params(0), params(1), params(2), Nothing)
-    End Sub
-
-    Private Sub SortRefsUserDefined(ByVal params As Object)
-        SortRefs2(params(0), params(1), params(2), params(3))
-    End Sub
-
     Friend Sub ShowPrgsForm(ByVal msg As String, ByVal max As Integer, Optional ByVal useTimer As Boolean = False, Optional ByVal useWrapper As Boolean = False)
         prgsForm = New ProgressForm(msg, msg, max, useTimer, useWrapper)
         prgsForm.Show()
@@ -381,6 +370,71 @@ Partial Public Class MainForm
             CircleFootnotesGo()
         End With
     End Sub
+
+    ''' <summary>
+    ''' Circles every plain endnote number, the reference in the text and the number at the start
+    ''' of the endnote, as InsertEndNoteCircledNum builds them. Endnotes already circled are left
+    ''' as they are. The progress moves twice per endnote.
+    ''' </summary>
+    Private Sub CircleEndnotesGo()
+        Dim doc As Word.Document = wdObj.ActiveDocument
+        Dim rng As Word.Range
+        Dim num As Integer
+        For i As Integer = 1 To doc.Endnotes.Count
+            num = GetNoteNum(doc.Endnotes.Item(i).Reference, True)
+            rng = doc.Endnotes.Item(i).Reference
+            If Not IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, False)
+            prgsForm.IncrePrgs()
+            rng = GetNoteMarkRng(doc.Endnotes.Item(i).Range, True)
+            If Not IsNothing(rng) AndAlso Not IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, True)
+            prgsForm.IncrePrgs()
+        Next
+        SetEntBaseLineAlignmentCenter()
+    End Sub
+
+    Private Sub CircleFootnotesGo()
+        Dim doc As Word.Document = wdObj.ActiveDocument
+        Dim rng As Word.Range
+        Dim num As Integer
+        For i As Integer = 1 To doc.Footnotes.Count
+            num = GetNoteNum(doc.Footnotes.Item(i).Reference, False)
+            rng = doc.Footnotes.Item(i).Reference
+            If Not IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, False)
+            prgsForm.IncrePrgs()
+            rng = GetNoteMarkRng(doc.Footnotes.Item(i).Range, False)
+            If Not IsNothing(rng) AndAlso Not IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, True)
+            prgsForm.IncrePrgs()
+        Next
+        SetFntBaseLineAlignmentCenter()
+    End Sub
+
+    ''' <summary>
+    ''' Centres the baseline of every endnote paragraph, so the circled number sits on the line as
+    ''' after InsertEndNoteCircledNum.
+    ''' </summary>
+    Private Sub SetEntBaseLineAlignmentCenter()
+        For Each aWdEn As Word.Endnote In wdObj.ActiveDocument.Endnotes
+            aWdEn.Range.ParagraphFormat.BaseLineAlignment = Word.WdBaselineAlignment.wdBaselineAlignCenter
+        Next
+    End Sub
+
+    Private Sub SetFntBaseLineAlignmentCenter()
+        For Each aWdFt As Word.Footnote In wdObj.ActiveDocument.Footnotes
+            aWdFt.Range.ParagraphFormat.BaseLineAlignment = Word.WdBaselineAlignment.wdBaselineAlignCenter
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Whether the editor is still there with a document open. A closed editor throws, which counts
+    ''' as not active.
+    ''' </summary>
+    Friend Function IsWdObjActive() As Boolean
+        Try
+            If wdObj.Documents.Count <> 0 Then Return True
+        Catch ex As Exception
+        End Try
+        Return False
+    End Function
 
     Private Sub SortSeqCircledNumbers()
         Dim cnt As Integer

@@ -368,6 +368,404 @@ Partial Public Class MainForm
         End With
     End Sub
 
+    ''' <summary>
+    ''' The range of the bookmark that the NOTEREF field holding rng points to, or Nothing. rng is
+    ''' not changed.
+    ''' </summary>
+    Private Function GetBmRng4mCrRng(ByVal rng As Word.Range) As Word.Range
+        Dim fldRng As Word.Range = GetFieldRng4mInnerRng(rng.Duplicate)
+        Dim codeRng As Word.Range = Nothing
+        If IsNothing(fldRng) Then Return Nothing
+        ' Fields come in the order of their beginnings, so the last one whose code holds rng is the
+        ' NOTEREF field itself, not a circle field wrapped around it.
+        For Each fld As Word.Field In fldRng.Fields
+            If rng.InRange(fld.Code) Then codeRng = fld.Code
+        Next
+        If IsNothing(codeRng) Then Return Nothing
+        Dim bmName As String = GetBmName4mCrField(codeRng.Text)
+        If bmName = "" Then Return Nothing
+        With wdObj.ActiveDocument
+            If Not .Bookmarks.Exists(bmName) Then Return Nothing
+            Return .Bookmarks.Item(bmName).Range
+        End With
+    End Function
+
+    ''' <summary>
+    ''' True when rng lies in a cross-reference (NOTEREF field) to an endnote number. Whether the
+    ''' cross-reference is already wrapped in a circle field is left to GetRng4CircledNumbersCr.
+    ''' </summary>
+    Private Function IsRngInEndnoteCr(ByVal rng As Word.Range) As Boolean
+        Dim bmRng As Word.Range = GetBmRng4mCrRng(rng)
+        If IsNothing(bmRng) Then Return False
+        Return bmRng.Endnotes.Count <> 0
+    End Function
+
+    Private Function IsRngInFootnoteCr(ByVal rng As Word.Range) As Boolean
+        Dim bmRng As Word.Range = GetBmRng4mCrRng(rng)
+        If IsNothing(bmRng) Then Return False
+        Return bmRng.Footnotes.Count <> 0
+    End Function
+
+    ''' <summary>
+    ''' The number Word shows for the note whose reference mark is refRng: the starting number plus
+    ''' the notes up to it since the numbering last restarted (document, section or page).
+    ''' </summary>
+    Private Function GetNoteNum(ByVal refRng As Word.Range, ByVal isEndnote As Boolean) As Integer
+        Dim doc As Word.Document = wdObj.ActiveDocument
+        Dim numRule, startNum, fromPos As Integer
+        If isEndnote Then
+            numRule = doc.Content.EndnoteOptions.NumberingRule
+            startNum = doc.Content.EndnoteOptions.StartingNumber
+        Else
+            numRule = doc.Content.FootnoteOptions.NumberingRule
+            startNum = doc.Content.FootnoteOptions.StartingNumber
+        End If
+        If numRule = Word.WdNumberingRule.wdRestartSection Then
+            fromPos = refRng.Sections.Item(1).Range.Start
+        ElseIf numRule = Word.WdNumberingRule.wdRestartPage Then
+            fromPos = doc.GoTo(Word.WdGoToItem.wdGoToPage, Word.WdGoToDirection.wdGoToAbsolute,
+                               refRng.Information(Word.WdInformation.wdActiveEndPageNumber)).Start
+        End If
+        If isEndnote Then Return startNum - 1 + doc.Range(fromPos, refRng.End).Endnotes.Count
+        Return startNum - 1 + doc.Range(fromPos, refRng.End).Footnotes.Count
+    End Function
+
+    ''' <summary>
+    ''' The note's own number mark at the start of its text, or Nothing.
+    ''' </summary>
+    Private Function GetNoteMarkRng(ByVal noteRng As Word.Range, ByVal isEndnote As Boolean) As Word.Range
+        Dim rng As Word.Range = noteRng.Paragraphs.Item(1).Range
+        With rng.Find
+            .ClearFormatting()
+            .Text = IIf(isEndnote, "^e", "^f")
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            If .Execute() Then Return rng
+        End With
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Gives a note mark the circled number num, the way InsertFootNoteCircledNum and
+    ''' InsertEndNoteCircledNum build it: the mark inside a field, the drawn number right after the
+    ''' field, one character past the mark. A plain mark is wrapped first; on a circled one the old
+    ''' drawing is replaced.
+    ''' bNote picks the note-text look instead of the main-text one.
+    ''' </summary>
+    Private Sub CircleNoteMark(ByVal markRng As Word.Range, ByVal num As Integer, ByVal bNote As Boolean)
+        Dim rng, picRng As Word.Range
+        Dim fld As Word.Field = Nothing
+        ' Only 1 to 999 can be drawn.
+        If num <= 0 OrElse num >= 1000 Then Exit Sub
+        If IsRngInFieldCode(markRng.Duplicate) Then
+            rng = markRng.Duplicate
+            rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+            rng.Move(Word.WdUnits.wdCharacter, 1)
+            picRng = rng.Duplicate
+            picRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+            ' A wrapped mark without its drawing is not touched, so no text is deleted below.
+            If picRng.InlineShapes.Count = 0 Then Exit Sub
+        Else
+            fld = AddFieldBraces4Rng(markRng)
+            rng = fld.Code
+            ' As in the Cr routines: a space one character after the mark stands in for the old
+            ' drawing, so both cases delete the character after the new one.
+            rng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+            rng.InsertAfter(" ")
+            rng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+            rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+        End If
+        InsertCircledNum(num, bNote, rng)
+        If Not wpsVersion Then
+            rng.MoveStart(Word.WdUnits.wdCharacter, 1)
+            rng.Delete()
+        End If
+        If Not IsNothing(fld) Then fld.ShowCodes = False
+    End Sub
+
+    ''' <summary>
+    ''' Gives every circled endnote mark of the document, in the text and at the start of the
+    ''' endnote, the number Word now shows for that endnote. Plain endnotes stay plain.
+    ''' </summary>
+    Private Sub SortEntCircledNumbers4AllGo()
+        Dim doc As Word.Document = wdObj.ActiveDocument
+        Dim rng As Word.Range
+        Dim num As Integer
+        For i As Integer = 1 To doc.Endnotes.Count
+            num = GetNoteNum(doc.Endnotes.Item(i).Reference, True)
+            rng = doc.Endnotes.Item(i).Reference
+            If IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, False)
+            prgsForm.IncrePrgs()
+            rng = GetNoteMarkRng(doc.Endnotes.Item(i).Range, True)
+            If Not IsNothing(rng) AndAlso IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, True)
+            prgsForm.IncrePrgs()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' As SortEntCircledNumbers4AllGo for the endnotes of the selection (rngType4Sorting 2) or of
+    ''' its first section (1). The spans are stored in rngNormal4CrSort and rngEnts4CrSort for the
+    ''' Cr pass, as RemoveFntNumbersCircles4SelectedGo does.
+    ''' </summary>
+    Private Sub SortEntCircledNumbers4SelectedGo()
+        Dim entCount, num As Integer
+        Dim ents As Word.Endnotes
+        Dim rng, rngEnts As Word.Range
+        With wdObj.Selection
+            If rngType4Sorting = 1 Then
+                ents = .Sections(1).Range.Endnotes
+            Else
+                ents = .Endnotes
+            End If
+            entCount = ents.Count
+            rngNormal4CrSort = .Document.Range(ents(1).Reference.Start, ents(entCount).Reference.End)
+            rngEnts = ents(1).Range
+            If Not wpsVersion Then
+                rngEnts.MoveStart(Word.WdUnits.wdParagraph, -1)
+            End If
+            rngEnts.MoveEnd(Word.WdUnits.wdParagraph, entCount)
+        End With
+        rngEnts4CrSort = rngEnts.Duplicate
+        For i As Integer = 1 To entCount
+            num = GetNoteNum(ents(i).Reference, True)
+            rng = ents(i).Reference
+            If IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, False)
+            prgsForm.IncrePrgs()
+            rng = GetNoteMarkRng(ents(i).Range, True)
+            If Not IsNothing(rng) AndAlso IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, True)
+            prgsForm.IncrePrgs()
+        Next
+    End Sub
+
+    Private Sub SortFntCircledNumbers4AllGo()
+        Dim doc As Word.Document = wdObj.ActiveDocument
+        Dim rng As Word.Range
+        Dim num As Integer
+        For i As Integer = 1 To doc.Footnotes.Count
+            num = GetNoteNum(doc.Footnotes.Item(i).Reference, False)
+            rng = doc.Footnotes.Item(i).Reference
+            If IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, False)
+            prgsForm.IncrePrgs()
+            rng = GetNoteMarkRng(doc.Footnotes.Item(i).Range, False)
+            If Not IsNothing(rng) AndAlso IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, True)
+            prgsForm.IncrePrgs()
+        Next
+    End Sub
+
+    Private Sub SortFntCircledNumbers4SelectedGo()
+        Dim fntCount, num As Integer
+        Dim fnts As Word.Footnotes
+        Dim rng, rngFnts As Word.Range
+        With wdObj.Selection
+            If rngType4Sorting = 1 Then
+                fnts = .Sections(1).Range.Footnotes
+            Else
+                fnts = .Footnotes
+            End If
+            fntCount = fnts.Count
+            rngNormal4CrSort = .Document.Range(fnts(1).Reference.Start, fnts(fntCount).Reference.End)
+            rngFnts = fnts(1).Range
+            If Not wpsVersion Then
+                rngFnts.MoveStart(Word.WdUnits.wdParagraph, -1)
+            End If
+            rngFnts.MoveEnd(Word.WdUnits.wdParagraph, fntCount)
+        End With
+        rngFnts4CrSort = rngFnts.Duplicate
+        For i As Integer = 1 To fntCount
+            num = GetNoteNum(fnts(i).Reference, False)
+            rng = fnts(i).Reference
+            If IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, False)
+            prgsForm.IncrePrgs()
+            rng = GetNoteMarkRng(fnts(i).Range, False)
+            If Not IsNothing(rng) AndAlso IsRngInFieldCode(rng.Duplicate) Then CircleNoteMark(rng, num, True)
+            prgsForm.IncrePrgs()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' SortEntCircledNumbersCr4AllGo kept to the spans that SortEntCircledNumbers4SelectedGo stored
+    ''' in rngNormal4CrSort and rngEnts4CrSort. A match outside them ends its pass.
+    ''' </summary>
+    Private Sub SortEntCircledNumbersCr4SelectedGo()
+        Dim rng As Word.Range, eumRng As Word.Range, acvRng As Word.Range
+        Dim fld As Word.Field, fldRng As Word.Range
+        Dim num As Integer
+        Dim rngNormal As Word.Range = rngNormal4CrSort.Duplicate
+        Dim rngEnts As Word.Range = rngEnts4CrSort.Duplicate
+
+        rng = rngNormal.Duplicate
+        With rng.Find
+            .ClearFormatting()
+            .Text = "NOTEREF _"
+
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+
+            While .Execute()
+                acvRng = rng.Duplicate
+                If (Not acvRng.InRange(rngNormal)) Then Exit While
+                rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                If (Not IsRngInEndnoteCr(acvRng)) Then Continue While
+
+                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
+                If (IsNothing(eumRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+
+                    fld = AddFieldBraces4Rng(fldRng)
+                    eumRng = fld.Code
+
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    eumRng.InsertAfter(" ")
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                End If
+
+                num = GetNum4CircledNumbersCr(eumRng)
+                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+
+                If (num <= 0 OrElse num >= 1000) Then Continue While
+
+                InsertCircledNum(num, False, eumRng)
+                If (Not wpsVersion) Then
+                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    eumRng.Delete()
+                End If
+
+            End While
+        End With
+
+        ' Extending by one paragraph takes in the whole last paragraph of the notes.
+        rngEnts.MoveEnd(Word.WdUnits.wdParagraph, 1)
+        rng = rngEnts.Duplicate
+        With rng.Find
+            .ClearFormatting()
+            .Text = "NOTEREF _"
+
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+
+            While .Execute()
+                acvRng = rng.Duplicate
+                If (Not acvRng.InRange(rngEnts)) Then Exit While
+                rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                If (Not IsRngInEndnoteCr(acvRng)) Then Continue While
+
+                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
+                If (IsNothing(eumRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+
+                    fld = AddFieldBraces4Rng(fldRng)
+                    eumRng = fld.Code
+
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    eumRng.InsertAfter(" ")
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                End If
+
+                num = GetNum4CircledNumbersCr(eumRng)
+                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+
+                If (num <= 0 OrElse num >= 1000) Then Continue While
+
+                InsertCircledNum(num, True, eumRng)
+                If (Not wpsVersion) Then
+                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    eumRng.Delete()
+                End If
+
+            End While
+        End With
+    End Sub
+
+    Private Sub SortFntCircledNumbersCr4SelectedGo()
+        Dim rng As Word.Range, eumRng As Word.Range, acvRng As Word.Range
+        Dim fld As Word.Field, fldRng As Word.Range
+        Dim num As Integer
+        Dim rngNormal As Word.Range = rngNormal4CrSort.Duplicate
+        Dim rngFnts As Word.Range = rngFnts4CrSort.Duplicate
+
+        rng = rngNormal.Duplicate
+        With rng.Find
+            .ClearFormatting()
+            .Text = "NOTEREF _"
+
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+
+            While .Execute()
+                acvRng = rng.Duplicate
+                If (Not acvRng.InRange(rngNormal)) Then Exit While
+                rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                If (Not IsRngInFootnoteCr(acvRng)) Then Continue While
+
+                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
+                If (IsNothing(eumRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+
+                    fld = AddFieldBraces4Rng(fldRng)
+                    eumRng = fld.Code
+
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    eumRng.InsertAfter(" ")
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                End If
+
+                num = GetNum4CircledNumbersCr(eumRng)
+                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+
+                If (num <= 0 OrElse num >= 1000) Then Continue While
+
+                InsertCircledNum(num, False, eumRng)
+                If (Not wpsVersion) Then
+                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    eumRng.Delete()
+                End If
+
+            End While
+        End With
+
+        ' Extending by one paragraph takes in the whole last paragraph of the notes.
+        rngFnts.MoveEnd(Word.WdUnits.wdParagraph, 1)
+        rng = rngFnts.Duplicate
+        With rng.Find
+            .ClearFormatting()
+            .Text = "NOTEREF _"
+
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+
+            While .Execute()
+                acvRng = rng.Duplicate
+                If (Not acvRng.InRange(rngFnts)) Then Exit While
+                rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                If (Not IsRngInFootnoteCr(acvRng)) Then Continue While
+
+                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
+                If (IsNothing(eumRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+
+                    fld = AddFieldBraces4Rng(fldRng)
+                    eumRng = fld.Code
+
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    eumRng.InsertAfter(" ")
+                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                End If
+
+                num = GetNum4CircledNumbersCr(eumRng)
+                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+
+                If (num <= 0 OrElse num >= 1000) Then Continue While
+
+                InsertCircledNum(num, True, eumRng)
+                If (Not wpsVersion) Then
+                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    eumRng.Delete()
+                End If
+
+            End While
+        End With
+    End Sub
+
     Private Function IsEndnoteSelected() As Boolean
         Dim selObj As Word.Selection, num As Integer
         selObj = wdObj.Selection

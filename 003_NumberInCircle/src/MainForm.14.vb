@@ -364,6 +364,292 @@ Partial Public Class MainForm
         End With
     End Sub
 
+    ''' <summary>
+    ''' RemoveFntNumbersCircles4SelectedGo over the whole document: every footnote mark in the text
+    ''' and in the footnote story that sits in a field loses its field and the drawing after it.
+    ''' </summary>
+    Private Sub RemoveFntNumbersCircles4AllGo()
+        Dim doc As Word.Document = wdObj.ActiveDocument
+        Dim rng, rngFound As Word.Range
+        Dim xmlText As String
+        Dim fldMain, fldNote As Word.Field
+        rng = doc.Content
+        With rng.Find
+            .ClearFormatting()
+            .Text = "^f"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If IsRngInFieldCode(rngFound.Duplicate) Then
+                    rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                    rng.Move(Word.WdUnits.wdCharacter, 1)
+                    rng.Delete(Word.WdUnits.wdCharacter, 1)
+                    fldMain = GetFld4mInnerRng(rngFound.Duplicate)
+                    CustomRecordPause()
+                    xmlText = rngFound.WordOpenXML
+                    CustomRecordResume()
+                    rngFound.Delete()
+                    rng.InsertXML(xmlText)
+                    If Not wpsVersion Then
+                        RemoveParaSign(rng.Duplicate)
+                    End If
+                    fldMain.Delete()
+                End If
+                prgsForm.IncrePrgs()
+            Loop
+        End With
+        rng = doc.Footnotes(1).Range
+        rng.WholeStory()
+        With rng.Find
+            .ClearFormatting()
+            .Text = "^f"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If IsRngInFieldCode(rngFound.Duplicate) Then
+                    rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                    rng.Move(Word.WdUnits.wdCharacter, 1)
+                    rng.Delete(Word.WdUnits.wdCharacter, 1)
+                    fldNote = GetFld4mInnerRng(rngFound.Duplicate)
+                    CustomRecordPause()
+                    xmlText = rngFound.WordOpenXML
+                    CustomRecordResume()
+                    rngFound.Delete()
+                    rng.InsertXML(xmlText)
+                    If Not wpsVersion Then
+                        RemoveParaSign(rng.Duplicate)
+                    End If
+                    fldNote.Delete()
+                End If
+                prgsForm.IncrePrgs()
+            Loop
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The endnote counterpart of RemoveFntNumbersCircles4AllGo.
+    ''' </summary>
+    Private Sub RemoveEntNumbersCircles4AllGo()
+        Dim doc As Word.Document = wdObj.ActiveDocument
+        Dim rng, rngFound As Word.Range
+        Dim xmlText As String
+        Dim fldMain, fldNote As Word.Field
+        rng = doc.Content
+        With rng.Find
+            .ClearFormatting()
+            .Text = "^e"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If IsRngInFieldCode(rngFound.Duplicate) Then
+                    rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                    rng.Move(Word.WdUnits.wdCharacter, 1)
+                    rng.Delete(Word.WdUnits.wdCharacter, 1)
+                    fldMain = GetFld4mInnerRng(rngFound.Duplicate)
+                    CustomRecordPause()
+                    xmlText = rngFound.WordOpenXML
+                    CustomRecordResume()
+                    rngFound.Delete()
+                    rng.InsertXML(xmlText)
+                    If Not wpsVersion Then
+                        RemoveParaSign(rng.Duplicate)
+                    End If
+                    fldMain.Delete()
+                End If
+                prgsForm.IncrePrgs()
+            Loop
+        End With
+        rng = doc.Endnotes(1).Range
+        rng.WholeStory()
+        With rng.Find
+            .ClearFormatting()
+            .Text = "^e"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If IsRngInFieldCode(rngFound.Duplicate) Then
+                    rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                    rng.Move(Word.WdUnits.wdCharacter, 1)
+                    rng.Delete(Word.WdUnits.wdCharacter, 1)
+                    fldNote = GetFld4mInnerRng(rngFound.Duplicate)
+                    CustomRecordPause()
+                    xmlText = rngFound.WordOpenXML
+                    CustomRecordResume()
+                    rngFound.Delete()
+                    rng.InsertXML(xmlText)
+                    If Not wpsVersion Then
+                        RemoveParaSign(rng.Duplicate)
+                    End If
+                    fldNote.Delete()
+                End If
+                prgsForm.IncrePrgs()
+            Loop
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The endnote counterpart of RemoveFntNumbersCircles4SelectedGo: ^e matches endnote marks, and
+    ''' the spans go to rngNormal4CrSort and rngEnts4CrSort.
+    ''' </summary>
+    Private Sub RemoveEntNumbersCircles4SelectedGo()
+        Dim entCount As Integer
+        Dim ents As Word.Endnotes
+        Dim rng, rngFound, rngEnts, rngNormal As Word.Range
+        Dim xmlText As String
+        Dim fldMain, fldNote As Word.Field
+        With wdObj.Selection
+            If rngType4Sorting = 1 Then
+                ents = .Sections(1).Range.Endnotes
+            Else
+                ents = .Endnotes
+            End If
+            entCount = ents.Count
+            rngNormal = .Document.Range(ents(1).Reference.Start, ents(entCount).Reference.End)
+            rngEnts = ents(1).Range
+            If Not wpsVersion Then
+                rngEnts.MoveStart(Word.WdUnits.wdParagraph, -1)
+            End If
+            rngEnts.MoveEnd(Word.WdUnits.wdParagraph, entCount)
+        End With
+        rngNormal4CrSort = rngNormal.Duplicate
+        rngEnts4CrSort = rngEnts.Duplicate
+        rng = rngNormal.Duplicate
+        With rng.Find
+            .ClearFormatting()
+            .Text = "^e"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If Not rngFound.InRange(rngNormal) Then Exit Do
+                If IsRngInFieldCode(rngFound.Duplicate) Then
+                    rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                    rng.Move(Word.WdUnits.wdCharacter, 1)
+                    rng.Delete(Word.WdUnits.wdCharacter, 1)
+                    fldMain = GetFld4mInnerRng(rngFound.Duplicate)
+                    CustomRecordPause()
+                    xmlText = rngFound.WordOpenXML
+                    CustomRecordResume()
+                    rngFound.Delete()
+                    rng.InsertXML(xmlText)
+                    If Not wpsVersion Then
+                        RemoveParaSign(rng.Duplicate)
+                    End If
+                    fldMain.Delete()
+                End If
+                prgsForm.IncrePrgs()
+            Loop
+        End With
+        rngEnts.MoveEnd(Word.WdUnits.wdParagraph, 1)
+        rng = rngEnts.Duplicate
+        With rng.Find
+            .ClearFormatting()
+            .Text = "^e"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If Not rngFound.InRange(rngEnts) Then Exit Do
+                If IsRngInFieldCode(rngFound.Duplicate) Then
+                    rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                    rng.Move(Word.WdUnits.wdCharacter, 1)
+                    rng.Delete(Word.WdUnits.wdCharacter, 1)
+                    fldNote = GetFld4mInnerRng(rngFound.Duplicate)
+                    CustomRecordPause()
+                    xmlText = rngFound.WordOpenXML
+                    CustomRecordResume()
+                    rngFound.Delete()
+                    rng.InsertXML(xmlText)
+                    If Not wpsVersion Then
+                        RemoveParaSign(rng.Duplicate)
+                    End If
+                    fldNote.Delete()
+                End If
+                prgsForm.IncrePrgs()
+            Loop
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The footnote counterpart of RemoveEntNumbersCrCircles4SelectedGo, on the spans that
+    ''' RemoveFntNumbersCircles4SelectedGo stored in rngNormal4CrSort and rngFnts4CrSort.
+    ''' </summary>
+    Private Sub RemoveFntNumbersCrCircles4SelectedGo()
+        Dim rng, rngFound, rngCircle, rngFnts As Word.Range
+        Dim rngNormal As Word.Range = rngNormal4CrSort.Duplicate
+        rngFnts = rngFnts4CrSort.Duplicate
+        rng = rngNormal.Duplicate
+        Dim xmlText As String
+        Dim fldMain, fldNote As Word.Field
+        With rng.Find
+            .ClearFormatting()
+            .Text = "NOTEREF _"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If Not rngFound.InRange(rngNormal) Then Exit Do
+                rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                If IsRngInFootnoteCr(rngFound) Then
+                    rngCircle = GetRng4CircledNumbersCr(rngFound.Duplicate)
+                    If Not IsNothing(rngCircle) Then
+                        fldMain = rngCircle.Fields(1)
+                        rngCircle.MoveStart(Word.WdUnits.wdCharacter, 1)
+                        rngCircle.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                        CustomRecordPause()
+                        xmlText = rngCircle.WordOpenXML
+                        CustomRecordResume()
+                        rngCircle.Delete()
+                        rng.Move(Word.WdUnits.wdCharacter, 1)
+                        rng.Delete(Word.WdUnits.wdCharacter, 1)
+                        rng.InsertXML(xmlText)
+                        If Not wpsVersion Then
+                            RemoveParaSign(rng.Duplicate)
+                        End If
+                        fldMain.Delete()
+                    End If
+                End If
+            Loop
+        End With
+        ' Extending by one paragraph takes in the whole last paragraph of the footnotes.
+        rngFnts.MoveEnd(Word.WdUnits.wdParagraph, 1)
+        rng = rngFnts.Duplicate
+        With rng.Find
+            .ClearFormatting()
+            .Text = "NOTEREF _"
+            .Forward = True
+            .Wrap = Word.WdFindWrap.wdFindStop
+            Do While .Execute
+                rngFound = rng.Duplicate
+                If Not rngFound.InRange(rngFnts) Then Exit Do
+                rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                If IsRngInFootnoteCr(rngFound) Then
+                    rngCircle = GetRng4CircledNumbersCr(rngFound.Duplicate)
+                    If Not IsNothing(rngCircle) Then
+                        fldNote = rngCircle.Fields(1)
+                        rngCircle.MoveStart(Word.WdUnits.wdCharacter, 1)
+                        rngCircle.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                        CustomRecordPause()
+                        xmlText = rngCircle.WordOpenXML
+                        CustomRecordResume()
+                        rngCircle.Delete()
+                        rng.Move(Word.WdUnits.wdCharacter, 1)
+                        rng.Delete(Word.WdUnits.wdCharacter, 1)
+                        rng.InsertXML(xmlText)
+                        If Not wpsVersion Then
+                            RemoveParaSign(rng.Duplicate)
+                        End If
+                        fldNote.Delete()
+                    End If
+                End If
+            Loop
+        End With
+    End Sub
+
 #End Region
 
 End Class

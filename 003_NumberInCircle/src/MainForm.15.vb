@@ -605,6 +605,69 @@ Partial Public Class MainForm
             Return False
         End If
     End Function
+    ''' <summary>
+    ''' The NicId that binds a registration code (or, below, a trial code) to this machine: 32 hex
+    ''' digits of the code and the machine name, with "1" at index 8. UpdateNicId puts "l" there,
+    ''' after which the stored id no longer matches.
+    ''' </summary>
+    Friend Function CalcNicId4mRc(ByVal rc As String) As String
+        Return CalcNicId("R" & rc)
+    End Function
+    Friend Function CalcNicId4mTc(ByVal tc As String) As String
+        Return CalcNicId("T" & tc)
+    End Function
+    Private Function CalcNicId(ByVal sn As String) As String
+        Dim hash As Byte()
+        Using md5 As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create()
+            hash = md5.ComputeHash(System.Text.Encoding.UTF8.GetBytes(sn & "|" & Environment.MachineName))
+        End Using
+        Dim hex As String = BitConverter.ToString(hash).Replace("-", "")
+        Return hex.Substring(0, 8) & "1" & hex.Substring(9)
+    End Function
+    ''' <summary>
+    ''' A new registration code for the user to buy: five groups of six capital letters or digits
+    ''' joined by dashes. It is worth nothing until it has been paid for and the server knows it.
+    ''' </summary>
+    Friend Function GenerateRC() As String
+        Const chars As String = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ"
+        Dim bytes(29) As Byte
+        Using rng As System.Security.Cryptography.RandomNumberGenerator = System.Security.Cryptography.RandomNumberGenerator.Create()
+            rng.GetBytes(bytes)
+        End Using
+        Dim newRC As String = ""
+        For i As Integer = 0 To 29
+            If i > 0 AndAlso i Mod 6 = 0 Then newRC &= "-"
+            newRC &= chars(bytes(i) Mod chars.Length)
+        Next
+        Return newRC
+    End Function
+    ''' <summary>
+    ''' Drops a registration code that failed its check from the mru file, so the registration
+    ''' dialog opens without it and offers a code to buy instead.
+    ''' </summary>
+    Private Sub RegenRC()
+        rc = ""
+        UpdateMruXmlFileSerialNum(rc)
+    End Sub
+    ''' <summary>
+    ''' FnSBW is "l" once a check has found that the serial number in use here is no valid
+    ''' purchase (timerMP, MpWdObj). Such a copy tells the user and ends.
+    ''' </summary>
+    Private Sub InitPiery()
+        If mruObj.mruXElem.Element("FnSBW").Value = "l" Then
+            ShowMsg4PieryDectected()
+            End
+        End If
+    End Sub
+    ''' <summary>
+    ''' Starts a fresh check for the add-in. True only when this MainForm holds a licence state
+    ''' that an earlier check has granted, which RegTryAddin then keeps.
+    ''' </summary>
+    Private Function InitWelnetroAddin() As Boolean
+        checkData4PurchFailed = False
+        checkData4TrialFailed = False
+        Return Registered OrElse RegWhileTryIt OrElse TryIt
+    End Function
 #End Region
 
 End Class

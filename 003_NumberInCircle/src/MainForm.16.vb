@@ -89,6 +89,37 @@ Partial Public Class MainForm
         '这一句中的参数提示字符会配到OK按钮上。
         TadShowMsg(My.Resources.TadStrings.msg4ChkData4PurchFailNormal, msgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
     End Sub
+    Friend Sub ShowMsg4ChkData4TrialException()
+        Dim msgTitle As Object = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+        TadShowMsg(My.Resources.TadStrings.msg4ChkData4TrialException, msgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+    End Sub
+    Friend Sub ShowMsg4ChkData4TrialFailSN()
+        Dim msgTitle As Object = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
+        TadShowMsg(My.Resources.TadStrings.msg4ChkData4TrialFailSN, msgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+    End Sub
+    Friend Sub ShowMsg4ChkData4TrialFailOnlineCnt()
+        Dim msgTitle As Object = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
+        TadShowMsg(My.Resources.TadStrings.msg4ChkData4TrialFailOnlineCnt, msgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+    End Sub
+    ''' <summary>
+    ''' No running Word (or WPS) with an open document was found.
+    ''' </summary>
+    Friend Sub ShowMsgDrawerNotWorkProperly()
+        Dim msgTitle As Object = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
+        TadShowMsg(My.Resources.TadStrings.msgDrawerNotWorkProperly, msgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+    End Sub
+    Friend Sub ShowMsgDocNotEditable()
+        Dim msgTitle As Object = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
+        TadShowMsg(My.Resources.TadStrings.msgDocNotEditable, msgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+    End Sub
+    ''' <summary>
+    ''' The running editor's object does not have the interface the program uses; exMsg is the
+    ''' cast's own message.
+    ''' </summary>
+    Friend Sub ShowMsgInterfaceCaseException(ByVal exMsg As String)
+        Dim msgTitle As Object = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+        TadShowMsg(My.Resources.TadStrings.msgInterfaceCaseException & vbCrLf & exMsg, msgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+    End Sub
     ''' <summary>
     ''' frm is ByRef so the caller's field itself becomes Nothing. Later IsNothing checks on
     ''' prgsForm and cnsForm rely on that, and a second call on the same field does nothing.

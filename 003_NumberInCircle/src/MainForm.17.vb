@@ -16,47 +16,6 @@ Partial Public Class MainForm
     Inherits Form
 
     ''' <summary>
-    ''' Set when this form was created from the ribbon. In that case closing skips the mutex release
-    ''' and the updater run.
-    ''' </summary>
-    Friend created4mRibbon As Boolean
-    Friend registeringWhileTry As Boolean
-    ''' <summary>
-    ''' The foreground window captured just before one of this form's pop-ups is shown.
-    ''' </summary>
-    Private fgHwndB4PopUp As IntPtr
-
-    Friend wpsVersion As Boolean
-    Friend urlHome As String
-
-    Friend mruObj As Mru
-    Friend xmlCt As String
-
-    Private bDrawerOpen As Boolean
-    Friend updateAfterClose As Boolean
-
-    Friend removeCirclesInBatch As Boolean
-    Private delRng4CircledNum As Boolean
-    Friend cnoForm As CircledNumOptionsForm
-    Friend cniForm As CircledNumInsForm
-
-    Private vdForm As VstorDownloadForm
-    Friend prgsForm As ProgressForm
-
-    Friend regTryForm As RegistrationTrialForm
-    Friend msgShowing As Boolean
-
-    Public Shared enVersion As Boolean
-
-    Friend WithEvents timerCheckData4Trial As System.Windows.Forms.Timer
-    Friend WithEvents timerCheckData4Purch As System.Windows.Forms.Timer
-    Friend WithEvents timerActivateWdObj As System.Windows.Forms.Timer
-    Friend WithEvents timerMP As System.Windows.Forms.Timer
-    Friend WithEvents timerRP As System.Windows.Forms.Timer
-    Friend WithEvents tsmiCheckUpdate As ToolStripMenuItem
-    Friend WithEvents tsmiCircledNum As ToolStripMenuItem
-
-    ''' <summary>
     ''' Renumbers the circled endnote marks, or removes their circles when removeCirclesInBatch is
     ''' set. The result is reported in one message box.
     ''' </summary>
@@ -352,7 +311,7 @@ Partial Public Class MainForm
         ' Only a serial number matching the purchase pattern reaches MpWdObj. Any other value only
         ' updates the MRU file.
         If ChkPattern4PurchSN(sn) Then
-            MpWdObj(sn, IIf(enVersion, "E", "S"), "T", "l")
+            MpWdObj(New String() {sn, IIf(enVersion, "E", "S"), "T", "l"})
         Else
             UpdateMruXmlFileFnsbW("l")
         End If
@@ -371,6 +330,102 @@ Partial Public Class MainForm
 
     Private Sub tsmiAddinWpsRibbon_Click(sender As Object, e As EventArgs) Handles tsmiAddinWpsRibbon.Click
         ToggleAddinHook2Wps()
+    End Sub
+
+    ''' <summary>
+    ''' Word takes the add-in as the VSTO solution WordRibbon\WordAddin_NIC.vsto beside the
+    ''' program, through VSTOInstaller of the VSTO runtime; a missing runtime is downloaded and
+    ''' installed first. Without the .vsto the COM add-in DLL is registered, as for WPS. The
+    ''' Exited handlers report the outcome; a tool that cannot start is reported at once.
+    ''' </summary>
+    Private Sub ToggleAddinHook2Word()
+        Dim remove As Boolean = tsmiAddInWordRibbon.Tag = "1"
+        Dim vstoPath As String = IO.Path.Combine(curDir, "WordRibbon", "WordAddin_NIC.vsto")
+        If Not IO.File.Exists(vstoPath) Then
+            If remove Then
+                StartProcess4Addin(GetRegAsmPath(), "/u """ & GetAddinDllPath() & """", AddressOf Process4UnregisterDllWord_Exited)
+            Else
+                StartProcess4Addin(GetRegAsmPath(), "/codebase """ & GetAddinDllPath() & """", AddressOf Process4RegisterDllWord_Exited)
+            End If
+            Exit Sub
+        End If
+        Dim vstoInstaller As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonProgramFiles), "microsoft shared\VSTO\10.0\VSTOInstaller.exe")
+        If remove Then
+            StartProcess4Addin(vstoInstaller, "/u """ & vstoPath & """ /s", AddressOf Process4UninstallVsto_Exited)
+            Exit Sub
+        End If
+        If Not IO.File.Exists(vstoInstaller) Then
+            vdForm = New VstorDownloadForm
+            TadShowDialog(vdForm, Me, False)
+            Dim vstorInstalled As Boolean = vdForm.vstorInstalled
+            DisposeFormAndEmptySpace(vdForm)
+            If Not vstorInstalled Then Exit Sub
+        End If
+        StartProcess4Addin(vstoInstaller, "/i """ & vstoPath & """ /s", AddressOf Process4InstallVsto_Exited)
+    End Sub
+
+    ''' <summary>
+    ''' WPS loads the COM add-in: its DLL is registered or unregistered with RegAsm.
+    ''' </summary>
+    Private Sub ToggleAddinHook2Wps()
+        If tsmiAddinWpsRibbon.Tag = "1" Then
+            StartProcess4Addin(GetRegAsmPath(), "/u """ & GetAddinDllPath() & """", AddressOf Process4UnregisterDllWPS_Exited)
+        Else
+            StartProcess4Addin(GetRegAsmPath(), "/codebase """ & GetAddinDllPath() & """", AddressOf Process4RegisterDllWPS_Exited)
+        End If
+    End Sub
+
+    Private Sub StartProcess4Addin(ByVal fileName As String, ByVal args As String, ByVal exitedHandler As EventHandler)
+        Dim proc As New Process()
+        Try
+            proc.StartInfo = New ProcessStartInfo(fileName, args)
+            proc.EnableRaisingEvents = True
+            AddHandler proc.Exited, exitedHandler
+            proc.Start()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, My.Resources.TadStrings.msgPrompt, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+        End Try
+    End Sub
+
+    Private Function GetRegAsmPath() As String
+        Return IO.Path.Combine(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "RegAsm.exe")
+    End Function
+
+    Private Function GetAddinDllPath() As String
+        Return IO.Path.Combine(curDir, "WordRibbon", "WordAddin_NIC.dll")
+    End Function
+
+    ''' <summary>
+    ''' The VSTO installer (HKCU) and RegistryGen's .reg (HKLM) register the add-in as
+    ''' WordAddin_NIC; the registered COM add-in is WordAddin_NIC.Connect, the key the add-in
+    ''' itself reads, which Word loads as well.
+    ''' </summary>
+    Private Function CheckRegistry4WordAddInNIC() As Boolean
+        Return RegKeyExists(Registry.CurrentUser, "Software\Microsoft\Office\Word\Addins\WordAddin_NIC") OrElse
+            RegKeyExists(Registry.LocalMachine, "SOFTWARE\Microsoft\Office\Word\Addins\WordAddin_NIC") OrElse
+            CheckRegistry4WpsAddInNIC()
+    End Function
+
+    Private Function CheckRegistry4WpsAddInNIC() As Boolean
+        Return RegKeyExists(Registry.CurrentUser, "Software\Microsoft\Office\Word\Addins\WordAddin_NIC.Connect")
+    End Function
+
+    Private Function RegKeyExists(ByVal root As RegistryKey, ByVal subKey As String) As Boolean
+        Try
+            Using key As RegistryKey = root.OpenSubKey(subKey)
+                Return Not IsNothing(key)
+            End Using
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    Private Sub UpdateText4SwitchWord2Wps()
+        If enVersion Then
+            tsmiSwitchWord2Wps2.Text = IIf(wpsVersion, "Switch to Word version", "Switch to WPS version")
+        Else
+            tsmiSwitchWord2Wps2.Text = IIf(wpsVersion, "切换到 Word版", "切换到 WPS版")
+        End If
     End Sub
 
     Private Sub tsmiCheckUpdate_Click(sender As Object, e As EventArgs) Handles tsmiCheckUpdate.Click

@@ -528,6 +528,17 @@ Partial Public Class MainForm
         tsmiIntroTMK.ToolTipText = My.Resources.TadStrings.tttIntroTMK
     End Sub
 
+    ''' <summary>
+    ''' The trial and purchase checks tick on their own intervals and look at TryIt, Registered and
+    ''' RegWhileTryIt themselves. timerMP checks once, half an hour on, that a registered copy runs
+    ''' with a purchase serial number.
+    ''' </summary>
+    Private Sub InitTimer()
+        timerCheckData4Trial.Start()
+        timerCheckData4Purch.Start()
+        If Registered Then timerMP.Start()
+    End Sub
+
     Private Sub InitCtrls4Addin()
         InitTimer()
     End Sub

@@ -12,8 +12,6 @@ Partial Public Class MainForm
 
     'the 2 variables maintained in the Mru file 
     'for updating
-    Public Const WM_PAINT As Int32 = &HF
-    Const WH_MOUSE_LL As Int32 = &HE
 
     ''' <summary>
     ''' ByRef lets these assignments reach the caller's variable even if TemplateSetup is a value
@@ -97,6 +95,50 @@ Partial Public Class MainForm
         End If
         Return New Mru(mruFullPath, 10)
     End Function
+
+    ''' <summary>
+    ''' When the settings file was first written; the trial period counts from it.
+    ''' </summary>
+    Private Function GetXmlCreationTime() As DateTime
+        Return File.GetCreationTime(mruDir & "\mru_nic.xdat")
+    End Function
+
+    ''' <summary>
+    ''' Writes every setting that InitProps reads back at the next start.
+    ''' </summary>
+    Private Sub UpdateMru()
+        mruObj.UpdateMruXmlFile(FormColor, FnIndent, FnSepIndent, NumberStyle, NumberRule, FnSBV, FnSBU, QuickScrollDoc, CurTemplateSetupID, ThesisTemplateSetups)
+        mruObj.UpdateMruXmlFileCircleNum(CircleNum)
+    End Sub
+
+    ' Single settings are written through to the file at once.
+    Friend Sub UpdateMruXmlFileSerialNum(ByVal serialNum As String)
+        mruObj.UpdateMruXmlFileSerialNum(serialNum)
+    End Sub
+    Friend Sub UpdateMruXmlFileNicId(ByVal nicId As String)
+        mruObj.UpdateMruXmlFileNicId(nicId)
+    End Sub
+    Friend Sub UpdateMruXmlFileRegTime(ByVal regTime As String)
+        mruObj.UpdateMruXmlFileRegTime(regTime)
+    End Sub
+    Friend Sub UpdateMruXmlFilePurchPeriod(ByVal purchPeriod As Integer)
+        mruObj.UpdateMruXmlFilePurchPeriod(purchPeriod)
+    End Sub
+    Friend Sub UpdateMruXmlFileMisc(ByVal misc As String)
+        mruObj.UpdateMruXmlFileMisc(misc)
+    End Sub
+    Friend Sub UpdateMruXmlFileFnsbW(ByVal fnsbw As String)
+        mruObj.UpdateMruXmlFileFnsbW(fnsbw)
+    End Sub
+    Friend Sub UpdateMruXmlFileFnsbX(ByVal fnsbx As String)
+        mruObj.UpdateMruXmlFileFnsbX(fnsbx)
+    End Sub
+    Friend Sub UpdateMruXmlFileWpsVersion(ByVal wpsVersion As Boolean)
+        mruObj.UpdateMruXmlFileWpsVersion(wpsVersion)
+    End Sub
+    Friend Sub UpdateMruXmlFileCircleNum(ByVal cn As ModTypeDef.CircleNum)
+        mruObj.UpdateMruXmlFileCircleNum(cn)
+    End Sub
 
     Friend Sub RunVstorInst()
         Dim proc As Process

@@ -428,6 +428,8 @@ Partial Public Class MainForm
         Dim g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
         Dim desktop As IntPtr = g.GetHdc
         Dim LogicalScreenHeight As Integer = GetDeviceCaps(desktop, DeviceCap.DESKTOPVERTRES)
+        g.ReleaseHdc(desktop)
+        g.Dispose()
         Dim PhysicalScreenHeight As Integer = Screen.PrimaryScreen.Bounds.Height
         Dim ratio As Single
         ratio = CSng(LogicalScreenHeight / PhysicalScreenHeight)

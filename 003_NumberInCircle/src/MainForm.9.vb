@@ -540,6 +540,13 @@ Partial Public Class MainForm
         sel = Nothing
     End Sub
 
+    ''' <summary>
+    ''' 选定内容不在正文中（如在脚注或尾注正文中）
+    ''' </summary>
+    Private Function IsSelNotInNormal() As Boolean
+        Return wdObj.Selection.StoryType <> Word.WdStoryType.wdMainTextStory
+    End Function
+
     Private Sub AddCR4FootNoteCircledNum(ByVal rng2 As Microsoft.Office.Interop.Word.Range)
         Dim fontName As String = ""
         Dim color As Integer

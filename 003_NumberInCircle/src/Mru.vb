@@ -257,6 +257,7 @@ Public Class Mru
         Next
 
         With mruXElem
+            .Element("FormColor").Value = formColor
             .Element("FnIndent").Value = fnIndent
             .Element("FnSepIndent").Value = fnSepIndent
             .Element("NumberStyle").Value = numberStyle
@@ -296,7 +297,7 @@ Public Class Mru
     Private Function Decrypt(cipherText As String) As String
         Dim passPhrase As String = "PASSPHRASE_PLACEHOLDER"
         Dim saltValue As String = "SALT_PLACEHOLDER"
-        Dim initVector As String = "IV_PLACEHOLDER"
+        Dim initVector As String = "IV_PLACEHOLDER16"
         Dim keySize As Integer = 256
         Dim plainText As String
         plainText = RijndaelSimple.Decrypt(cipherText, passPhrase, saltValue, 1, initVector, keySize)
@@ -306,7 +307,7 @@ Public Class Mru
     Private Function Encrypt(plainText As String) As String
         Dim passPhrase As String = "PASSPHRASE_PLACEHOLDER"
         Dim saltValue As String = "SALT_PLACEHOLDER"
-        Dim initVector As String = "IV_PLACEHOLDER"
+        Dim initVector As String = "IV_PLACEHOLDER16"
         Dim keySize As Integer = 256
         Dim cipherText As String
         cipherText = RijndaelSimple.Encrypt(plainText, passPhrase, saltValue, 1, initVector, keySize)

@@ -520,11 +520,15 @@ Public Class RegistrationTrialForm
         Dim strSegmentNum As Integer
         Dim i As Integer
 
-        mgmtClass = New ManagementClass("Win32_ComputerSystemProduct")
-        For Each computerSystemProduct In mgmtClass.GetInstances()
-            UUID = Trim(CType(computerSystemProduct("UUID"), String))
-            Exit For
-        Next
+        ' Where WMI cannot answer, the machine has no UUID here, which the caller reports.
+        Try
+            mgmtClass = New ManagementClass("Win32_ComputerSystemProduct")
+            For Each computerSystemProduct In mgmtClass.GetInstances()
+                UUID = Trim(CType(computerSystemProduct("UUID"), String))
+                Exit For
+            Next
+        Catch ex As Exception
+        End Try
 
 
         If UUID = "" Then
