@@ -435,6 +435,7 @@ Partial Public Class MainForm
 
 		g2.Save()
 		g2.Dispose()
+		g.ReleaseHdc()
 		g.Dispose()
 		m.Dispose()
 		if delRng4CircledNum then rng.Delete()
@@ -602,6 +603,7 @@ Partial Public Class MainForm
 
         g2.Save()
         g2.Dispose()
+        g.ReleaseHdc()
         g.Dispose()
         m.Dispose()
         If delRng4CircledNum Then rng.Delete()

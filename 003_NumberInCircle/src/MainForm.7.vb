@@ -156,6 +156,7 @@ Partial Public Class MainForm
 
         g.Save()
         g.Dispose()
+        gg.ReleaseHdc()
         gg.Dispose()
         ' Disposing the metafile finishes writing tempFile, which must happen before AddPicture
         ' reads it.
@@ -328,6 +329,7 @@ Partial Public Class MainForm
 
         g.Save()
         g.Dispose()
+        gg.ReleaseHdc()
         gg.Dispose()
         mf1.Dispose()
 
@@ -450,6 +452,7 @@ Partial Public Class MainForm
 
         g.Save()
         g.Dispose()
+        gg.ReleaseHdc()
         gg.Dispose()
         mf1.Dispose()
 

@@ -221,6 +221,7 @@ Partial Public Class MainForm
         End If
         g.Save()
         g.Dispose()
+        gBmp.ReleaseHdc()
         gBmp.Dispose()
         ' The EMF at picPath is complete only after the metafile is disposed, so this must come
         ' before AddPicture reads the file.
@@ -352,6 +353,7 @@ Partial Public Class MainForm
         End If
         g.Save()
         g.Dispose()
+        gBmp.ReleaseHdc()
         gBmp.Dispose()
         m.Dispose()
         ' Unlike the other variants, this deletes the range whenever delRng4CircledNum is set,
@@ -464,6 +466,7 @@ Partial Public Class MainForm
         End If
         g.Save()
         g.Dispose()
+        gBmp.ReleaseHdc()
         gBmp.Dispose()
         m.Dispose()
         If delRng4CircledNum AndAlso wpsVersion Then
