@@ -13,7 +13,7 @@ build:
 
 test: build
 	mkdir -p bin
-	mono $(XUNIT) $(TESTS) -noshadow -parallel none | tee bin/xunit.log
+	timeout 1500 mono $(XUNIT) $(TESTS) -noshadow -parallel none | tee bin/xunit.log
 	awk '/Total:/ {gsub(",", ""); t += $$3; e += $$5; f += $$7; s += $$9} END {print t - e - f - s " passed, " e + f " failed, " s " skipped"}' bin/xunit.log
 
 .PHONY: build test
