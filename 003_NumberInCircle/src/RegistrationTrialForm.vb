@@ -555,9 +555,11 @@ Public Class RegistrationTrialForm
 
         affiName = ""
         uuidComputer = GetComputerUuid()
-        ' With no machine UUID, nothing is sent and the trial code box stays empty.
+        ' With no machine UUID, nothing is sent and the trial code box stays empty; btnTry_Click
+        ' then repeats why.
         If uuidComputer = "" Then
             TAD.mf.TadShowMsg(My.Resources.TadStrings.msgFail2GetUUID, My.Resources.TadStrings.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            msgGetTCfail = My.Resources.TadStrings.msgFail2GetUUID
             Return
         Else
             uuidComputer = ModifyUuid(uuidComputer)
@@ -1036,8 +1038,8 @@ Public Class RegistrationTrialForm
 
         tc = Trim(txtTC.Text)
         If tc = "" Then
-            ' msgGetTCfail holds the last server reply that was not a trial code, or the exception
-            ' text after the retries ran out.
+            ' msgGetTCfail holds the last server reply that was not a trial code, the exception
+            ' text after the retries ran out, or that the machine has no UUID.
             TAD.mf.TadShowMsg(msgGetTCfail, My.Resources.TadStrings.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Return
         End If

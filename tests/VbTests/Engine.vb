@@ -3,7 +3,9 @@
 ' are reached by name; Registered and TryIt are left alone.
 Public Class Engine
     Public ReadOnly App As New Word.Application()
-    Public ReadOnly MruDir As String = Path.Combine(Path.GetTempPath(), "nic" + Guid.NewGuid().ToString("N"))
+    ' A folder of its own inside one of its own: Mru carries over the settings of the newest settings
+    ' file found beside its folder (an earlier install), which would be another engine's.
+    Public ReadOnly MruDir As String = Path.Combine(Path.GetTempPath(), "nic" + Guid.NewGuid().ToString("N"), "mru")
     Public ReadOnly Form As MainForm
 
     Public Sub New(ParamArray paras() As String)
