@@ -5,7 +5,7 @@ SHELL := /bin/bash
 export MONO_IOMAP := all
 export MONO_CONFIG := $(CURDIR)/stubs/Win32/bin/mono.config
 XUNIT := $(HOME)/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
-TESTS := tests/VbTests/bin/Debug/net48/VbTests.dll
+TESTS := tests/VbTests/bin/Debug/net48/VbTests.dll tests/AddinTests/bin/Debug/net48/AddinTests.dll
 
 build:
 	$(MAKE) -C stubs/Win32

@@ -252,7 +252,7 @@ namespace WordAddin_NIC
 				MessageBox.Show(AddinStrings.msgTadFailed2Start + "\r\n" + AddinStrings.msgTadFailed2StartCause + "\r\n" + nicPath, NumberInCircle.My.Resources.TadStrings.msgExceptionWord, MessageBoxButtons.OK, MessageBoxIcon.Information);
 				return;
 			}
-			p.StartInfo.FileName = nicDir + "\\NumberInCircle.exe";
+			p.StartInfo.FileName = nicPath.Replace('\\', Path.DirectorySeparatorChar);
 			p.StartInfo.UseShellExecute = false;
 			p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden;
 			p.StartInfo.Arguments = "AddinWord";

@@ -939,10 +939,10 @@ Public Class RegistrationTrialForm
 
     Private Sub RegistrationTrialForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         With TAD.mf
-            ' When none of Registered, RegWhileTryIt or TryIt is set, End terminates the whole
-            ' process.
+            ' When none of Registered, RegWhileTryIt or TryIt is set, End terminates the tray
+            ' program; in the add-in, its ribbon stays disabled instead.
             If Not (.Registered OrElse .RegWhileTryIt OrElse .TryIt) Then
-                End
+                If Not TAD.mf.created4mRibbon Then End
                 If TAD.mf.created4mRibbon Then TAD.mf.ribbonUseAllowed = False
             Else
                 If TAD.mf.created4mRibbon Then TAD.mf.ribbonUseAllowed = True
