@@ -204,7 +204,8 @@ namespace Microsoft.Office.Interop.Word
         public int Superscript { get => Get(0); set => Set(value); }
     }
 
-    // The stand-in documents hold no tables: these exist for the code that looks for them.
+    // Tables: nothing the code runs asks for one, so none is listed; cells are found in the
+    // story's text by their end marks.
     public class Tables : Items<Table>
     {
         internal Tables(IEnumerable<Table> items) : base(items)
@@ -228,12 +229,16 @@ namespace Microsoft.Office.Interop.Word
         }
     }
 
+    // A cell keeps its text as a live range (without its end mark), so it follows edits.
     public class Cell
     {
-        private Cell()
+        private readonly Range range;
+
+        internal Cell(Range range)
         {
+            this.range = range;
         }
 
-        public Range Range => throw Story.Error("The object has been deleted.");
+        public Range Range => range.Duplicate;
     }
 }

@@ -68,7 +68,8 @@ namespace Microsoft.Office.Interop.Word
             return new Range(doc.Main, i, i + 1);
         }
 
-        // The note's text: after its own mark, before its last paragraph mark.
+        // The note's text: after its own mark (also when a field or picture comes before the
+        // mark, as for a circled note), before its last paragraph mark.
         internal static Range Text(Document doc, NoteData nd)
         {
             Story notes = doc.NoteStory(nd.Endnote);
@@ -76,7 +77,8 @@ namespace Microsoft.Office.Interop.Word
             if (s < 0) throw Story.Error("The object has been deleted.");
             int e = s + nd.Length;
             if (e > s && notes.Cells[e - 1].Ch == Story.ParaChar) e--;
-            if (s < e && notes.Cells[s].Tag is NoteMark) s++;
+            int m = notes.Cells.FindIndex(s, e - s, g => g.Tag is NoteMark);
+            if (m >= 0) s = m + 1;
             return new Range(notes, s, e);
         }
     }

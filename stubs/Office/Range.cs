@@ -151,10 +151,22 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
-        // The stand-in documents hold no tables.
+        // Nothing the code runs asks for a table itself: the list stays empty.
         public Tables Tables => new Tables(new Table[0]);
 
-        public Cells Cells => throw Story.Error("The requested member of the collection does not exist.");
+        // The table cells the range touches (a collapsed range: the cell holding it); outside a
+        // table Word throws.
+        public Cells Cells
+        {
+            get
+            {
+                List<Cell> list = Story.TableCells()
+                    .Where(c => StartPos == EndPos ? c[0] <= StartPos && StartPos <= c[1] : c[0] < EndPos && c[1] + 2 > StartPos)
+                    .Select(c => new Cell(new Range(Story, c[0], c[1]))).ToList();
+                if (list.Count == 0) throw Story.Error("The requested member of the collection does not exist.");
+                return new Cells(list);
+            }
+        }
 
         public Sections Sections => new Sections(new[] { new Section(Story.Doc) });
 

@@ -25,6 +25,7 @@ namespace Microsoft.Office.Interop.Word
             float[] size = ReadSize(FileName);
             p.Width = size != null ? size[0] : 12f;
             p.Height = size != null ? size[1] : p.Width;
+            p.NoAspect = size == null;
             Props fmt = target.Story.FmtAt(target.StartPos);
             target.Replace(new List<Glyph> { new Glyph(Story.PictureChar, p, fmt) });
             return new InlineShape(target.Story, p);
@@ -76,13 +77,14 @@ namespace Microsoft.Office.Interop.Word
             set => p.LockAspectRatio = value;
         }
 
-        // With the aspect ratio locked, setting one side scales the other.
+        // With the aspect ratio locked, setting one side scales the other (unless the file gave
+        // no size, so there is no aspect to keep).
         public float Width
         {
             get => p.Width;
             set
             {
-                if (p.LockAspectRatio == MsoTriState.msoTrue && p.Width > 0) p.Height = p.Height * value / p.Width;
+                if (p.LockAspectRatio == MsoTriState.msoTrue && !p.NoAspect && p.Width > 0) p.Height = p.Height * value / p.Width;
                 p.Width = value;
             }
         }
@@ -92,7 +94,7 @@ namespace Microsoft.Office.Interop.Word
             get => p.Height;
             set
             {
-                if (p.LockAspectRatio == MsoTriState.msoTrue && p.Height > 0) p.Width = p.Width * value / p.Height;
+                if (p.LockAspectRatio == MsoTriState.msoTrue && !p.NoAspect && p.Height > 0) p.Width = p.Width * value / p.Height;
                 p.Height = value;
             }
         }

@@ -1,6 +1,7 @@
 // Stands in for Word's text storage (no Office runs here): a story is a list of characters in
 // which Word's own control characters mark objects - Chr(19)/Chr(20)/Chr(21) field begin,
-// separator and end, Chr(2) a note reference, Chr(1) an inline picture, Chr(13) a paragraph end.
+// separator and end, Chr(2) a note reference, Chr(1) an inline picture, Chr(13) a paragraph end,
+// Chr(13)+Chr(7) the end of a table cell or row.
 // Every live Range of a story follows its insertions and deletions.
 using System;
 using System.Collections.Generic;
@@ -84,6 +85,8 @@ namespace Microsoft.Office.Interop.Word
         internal float Width;
         internal float Height;
         internal Core.MsoTriState LockAspectRatio = Core.MsoTriState.msoFalse;
+        // The file gave no size (libgdiplus leaves an EMF empty): there is no aspect to keep.
+        internal bool NoAspect;
     }
 
     internal sealed class FieldSpan
@@ -104,6 +107,7 @@ namespace Microsoft.Office.Interop.Word
         internal const char NoteChar = '\u0002';
         internal const char PictureChar = '\u0001';
         internal const char ParaChar = '\r';
+        internal const char CellChar = '\u0007';
 
         internal readonly Document Doc;
         internal readonly WdStoryType Type;
@@ -378,6 +382,37 @@ namespace Microsoft.Office.Interop.Word
             }
             if (b[b.Count - 1] != Cells.Count) b.Add(Cells.Count);
             return b;
+        }
+
+        // Table cells as Word's text marks them: each cell's text ends with Chr(13)+Chr(7) and
+        // each row with a further Chr(13)+Chr(7). A row's first cell starts at the start of its
+        // paragraph, each other cell right after the one before. A cell is (start, end) of its
+        // text without its end mark.
+        internal List<int[]> TableCells()
+        {
+            List<int[]> list = new List<int[]>();
+            int after = -1;
+            for (int i = 0; i + 1 < Cells.Count; i++)
+            {
+                if (Cells[i].Ch != ParaChar || Cells[i + 1].Ch != CellChar) continue;
+                if (i == after)
+                {
+                    after = -1;
+                }
+                else
+                {
+                    int s = after;
+                    if (s < 0)
+                    {
+                        s = i;
+                        while (s > 0 && Cells[s - 1].Ch != ParaChar && Cells[s - 1].Ch != CellChar) s--;
+                    }
+                    list.Add(new[] { s, i });
+                    after = i + 2;
+                }
+                i++;
+            }
+            return list;
         }
 
         internal void SetFmt(int start, int end, string name, object value)
