@@ -173,6 +173,11 @@ Partial Public Class MainForm
 
                 If (num > 0) Then
                     InsertCircledNum(num, False, eumRng)
+                    ' As in the Cr routines, the old drawing after the new one goes (WPS deletes it first).
+                    If (Not wpsVersion) Then
+                        eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                        eumRng.Delete()
+                    End If
                 End If
 
                 ' Progress advances once per successfully wrapped match.
