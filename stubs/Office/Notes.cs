@@ -10,11 +10,16 @@ using System.Reflection;
 
 namespace Microsoft.Office.Interop.Word
 {
-    internal sealed class NoteOptions
+    // A document's footnote or endnote options (Range.FootnoteOptions / EndnoteOptions).
+    public sealed class NoteOptions
     {
-        internal int StartingNumber = 1;
-        internal WdNoteNumberStyle NumberStyle = WdNoteNumberStyle.wdNoteNumberStyleArabic;
-        internal WdNumberingRule NumberingRule = WdNumberingRule.wdRestartContinuous;
+        internal NoteOptions()
+        {
+        }
+
+        public int StartingNumber { get; set; } = 1;
+        public WdNoteNumberStyle NumberStyle { get; set; } = WdNoteNumberStyle.wdNoteNumberStyleArabic;
+        public WdNumberingRule NumberingRule { get; set; } = WdNumberingRule.wdRestartContinuous;
     }
 
     // The notes of one kind that a range holds: by reference in the main text, by text in the
@@ -147,61 +152,5 @@ namespace Microsoft.Office.Interop.Word
         public Range Reference => NoteList.Reference(doc, nd);
 
         public Range Range => NoteList.Text(doc, nd);
-    }
-
-    public class FootnoteOptions
-    {
-        private readonly NoteOptions o;
-
-        internal FootnoteOptions(NoteOptions o)
-        {
-            this.o = o;
-        }
-
-        public int StartingNumber
-        {
-            get => o.StartingNumber;
-            set => o.StartingNumber = value;
-        }
-
-        public WdNoteNumberStyle NumberStyle
-        {
-            get => o.NumberStyle;
-            set => o.NumberStyle = value;
-        }
-
-        public WdNumberingRule NumberingRule
-        {
-            get => o.NumberingRule;
-            set => o.NumberingRule = value;
-        }
-    }
-
-    public class EndnoteOptions
-    {
-        private readonly NoteOptions o;
-
-        internal EndnoteOptions(NoteOptions o)
-        {
-            this.o = o;
-        }
-
-        public int StartingNumber
-        {
-            get => o.StartingNumber;
-            set => o.StartingNumber = value;
-        }
-
-        public WdNoteNumberStyle NumberStyle
-        {
-            get => o.NumberStyle;
-            set => o.NumberStyle = value;
-        }
-
-        public WdNumberingRule NumberingRule
-        {
-            get => o.NumberingRule;
-            set => o.NumberingRule = value;
-        }
     }
 }

@@ -136,9 +136,9 @@ namespace Microsoft.Office.Interop.Word
 
         public Endnotes Endnotes => new Endnotes(Story.Doc, this);
 
-        public FootnoteOptions FootnoteOptions => new FootnoteOptions(Story.Doc.FootnoteOpts);
+        public NoteOptions FootnoteOptions => Story.Doc.FootnoteOpts;
 
-        public EndnoteOptions EndnoteOptions => new EndnoteOptions(Story.Doc.EndnoteOpts);
+        public NoteOptions EndnoteOptions => Story.Doc.EndnoteOpts;
 
         public InlineShapes InlineShapes
         {
