@@ -604,7 +604,7 @@ Partial Public Class MainForm
             End Select
         Catch ex As Exception
         End Try
-        Return True
+        Return False
     End Function
 
     Friend Function CheckData4Trial(ByVal serialNum As String, ByVal wordTwpsF As String, ByVal misc As String) As Boolean

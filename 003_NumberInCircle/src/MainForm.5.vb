@@ -27,12 +27,12 @@ Partial Public Class MainForm
                 wdObj = DirectCast(Marshal.GetActiveObject("KWPS.Application"), Word.Application)
                 wdObj.ScreenUpdating = True
                 wdDocs = wdObj.Documents
-            Catch ex As COMException
+            Catch ex As Exception When TypeOf ex Is COMException OrElse TypeOf ex Is NotImplementedException
                 Try
                     wdObj = DirectCast(Marshal.GetActiveObject("WPS.Application"), Word.Application)
                     wdObj.ScreenUpdating = True
                     wdDocs = wdObj.Documents
-                Catch ex2 As COMException
+                Catch ex2 As Exception When TypeOf ex2 Is COMException OrElse TypeOf ex2 Is NotImplementedException
                     If showMsg Then
                         ShowMsgDrawerNotWorkProperly()
                     End If
@@ -57,12 +57,12 @@ Partial Public Class MainForm
                 wdObj = DirectCast(Marshal.GetActiveObject("Word.Application"), Word.Application)
                 wdObj.ScreenUpdating = True
                 wdDocs = wdObj.Documents
-            Catch ex As COMException
+            Catch ex As Exception When TypeOf ex Is COMException OrElse TypeOf ex Is NotImplementedException
                 Try
                     wdObj = DirectCast(Marshal.GetActiveObject("Word.Application.16"), Word.Application)
                     wdObj.ScreenUpdating = True
                     wdDocs = wdObj.Documents
-                Catch ex2 As COMException
+                Catch ex2 As Exception When TypeOf ex2 Is COMException OrElse TypeOf ex2 Is NotImplementedException
                     If showMsg Then
                         ShowMsgDrawerNotWorkProperly()
                     End If

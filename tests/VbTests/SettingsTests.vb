@@ -42,13 +42,15 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub EmptyTrialCodeRepeatsWhyNoneCameWhenTheMachineHasNoUuid()
+    Public Sub EmptyTrialCodeRepeatsWhyNoneCameAndAMadeUpOneIsRefusedOffline()
         Dim e As New Engine()
         Using reg As New RegistrationTrialForm(), a As New DialogAnswerer()
-            For Each handler In {"RegistrationTrialForm_Shown", "btnTry_Click"}
+            For Each handler In {"RegistrationTrialForm_Shown", "btnTry_Click", "btnTry_Click"}
                 GetType(RegistrationTrialForm).GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(reg, {reg, EventArgs.Empty})
+                reg.txtTC.Text = If(handler = "btnTry_Click", "WRONG", "")
             Next
-            Assert.Equal({Tad.msgInfo + ": " + Tad.msgFail2GetUUID, Tad.msgInfo + ": " + Tad.msgFail2GetUUID}, a.Texts)
+            ' With the server out of reach, the code's own offline check refuses a code it never gave.
+            Assert.Equal({Tad.msgInfo + ": " + Tad.msgFail2GetUUID, Tad.msgInfo + ": " + Tad.msgFail2GetUUID, Tad.msgInfoWord + ": " + Tad.msg4ChkData4TrialFailEndTime}, a.Texts)
         End Using
         Assert.False(e.Form.TryIt)
     End Sub

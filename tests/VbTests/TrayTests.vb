@@ -116,10 +116,10 @@ Public Class TrayTests
         End Using
     End Sub
 
-    ' The item itself first looks for a running editor (Marshal.GetActiveObject, which Mono lacks); the
-    ' menu keeps it off while an insertion panel is open.
+    ' The item looks for a running editor first (Marshal.GetActiveObject, which cannot look one up on Mono);
+    ' the menu keeps it off while an insertion panel is open.
     <Fact>
-    Public Sub CircledNumItemIsOffWhileTheInsertionPanelIsOpen()
+    Public Sub CircledNumItemIsOffWhileTheInsertionPanelIsOpenAndSaysWhenNoEditorIsFound()
         Dim f = New Engine("abc").Form
         f.AddinCircledNumIns()
         f.cmsNotifyIcon.Show(0, 0)
@@ -129,6 +129,10 @@ Public Class TrayTests
         f.cniForm.Close()
         f.cmsNotifyIcon.Show(0, 0)
         Assert.True(f.tsmiCircledNum.Enabled)
+        Using a As New DialogAnswerer()
+            f.tsmiCircledNum.PerformClick()
+            Assert.EndsWith(": " + Tad.msgDrawerNotWorkProperly, Assert.Single(a.Texts))
+        End Using
         f.cmsNotifyIcon.Close()
     End Sub
 
