@@ -11,15 +11,24 @@ using System.Text;
 
 namespace Microsoft.Office.Interop.Word
 {
-    // Word's collections: 1-based, default property Item, For Each.
+    // Word's collections: 1-based, default property Item, For Each. Made from a source, the
+    // collection is live, as Word's are: each call reads the document as it stands then.
     public class Items<T> : IEnumerable
     {
-        internal readonly List<T> List;
+        private readonly List<T> list;
+        private readonly Func<IEnumerable<T>> source;
 
         internal Items(IEnumerable<T> items)
         {
-            List = items.ToList();
+            list = items.ToList();
         }
+
+        internal Items(Func<IEnumerable<T>> source)
+        {
+            this.source = source;
+        }
+
+        internal List<T> List => source == null ? list : source().ToList();
 
         public int Count => List.Count;
 
@@ -176,7 +185,8 @@ namespace Microsoft.Office.Interop.Word
         {
             Props mark = DefaultFont.With("Superscript", -1);
             List<Glyph> list = new List<Glyph> { new Glyph(Story.NoteChar, NoteMark.Instance, mark) };
-            foreach (char c in text ?? "")
+            // Word puts a space after the mark of a note it makes.
+            foreach (char c in " " + text)
             {
                 list.Add(new Glyph(c, c == '\r' ? NotePara(endnote) : null, DefaultFont));
             }

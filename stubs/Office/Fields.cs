@@ -14,7 +14,7 @@ namespace Microsoft.Office.Interop.Word
     {
         private readonly Range scope;
 
-        internal Fields(Range scope, IEnumerable<Field> items) : base(items)
+        internal Fields(Range scope, Func<IEnumerable<Field>> items) : base(items)
         {
             this.scope = scope;
         }

@@ -1,7 +1,7 @@
 // Stands in for Word's Footnotes/Endnotes, Footnote/Endnote and their options
 // (Microsoft.Office.Interop.Word): no Office runs here. Add puts a reference mark Chr(2) at the
-// range and the note's text (its own mark, then a paragraph) in the notes story; notes are
-// numbered by the order of their references, from StartingNumber, in NumberStyle.
+// range and the note's text (its own mark, a space, the text, a paragraph mark) in the notes story;
+// notes are numbered by the order of their references, from StartingNumber, in NumberStyle.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -92,7 +92,7 @@ namespace Microsoft.Office.Interop.Word
     {
         private readonly Document doc;
 
-        internal Footnotes(Document doc, Range scope) : base(NoteList.Of(doc, scope, false).Select(nd => new Footnote(doc, nd)))
+        internal Footnotes(Document doc, Range scope) : base(() => NoteList.Of(doc, scope, false).Select(nd => new Footnote(doc, nd)))
         {
             this.doc = doc;
         }
@@ -109,7 +109,7 @@ namespace Microsoft.Office.Interop.Word
     {
         private readonly Document doc;
 
-        internal Endnotes(Document doc, Range scope) : base(NoteList.Of(doc, scope, true).Select(nd => new Endnote(doc, nd)))
+        internal Endnotes(Document doc, Range scope) : base(() => NoteList.Of(doc, scope, true).Select(nd => new Endnote(doc, nd)))
         {
             this.doc = doc;
         }

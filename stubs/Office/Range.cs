@@ -120,21 +120,22 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
-        // Fields that lie in the range or hold it, in the order of their beginnings.
+        // Fields that lie in the range or hold it, in the order of their beginnings. The live
+        // collections below keep a copy of the range, which follows the edits around it.
         public Fields Fields
         {
             get
             {
-                IEnumerable<FieldSpan> hits = Story.Fields().Where(f => StartPos == EndPos
-                    ? f.Begin < StartPos && StartPos <= f.End
-                    : f.Begin < EndPos && f.End >= StartPos);
-                return new Fields(this, hits.Select(f => new Field(Story, f.Data)));
+                Range r = Duplicate;
+                return new Fields(r, () => r.Story.Fields().Where(f => r.StartPos == r.EndPos
+                    ? f.Begin < r.StartPos && r.StartPos <= f.End
+                    : f.Begin < r.EndPos && f.End >= r.StartPos).Select(f => new Field(r.Story, f.Data)));
             }
         }
 
-        public Footnotes Footnotes => new Footnotes(Story.Doc, this);
+        public Footnotes Footnotes => new Footnotes(Story.Doc, Duplicate);
 
-        public Endnotes Endnotes => new Endnotes(Story.Doc, this);
+        public Endnotes Endnotes => new Endnotes(Story.Doc, Duplicate);
 
         public NoteOptions FootnoteOptions => Story.Doc.FootnoteOpts;
 
@@ -144,10 +145,10 @@ namespace Microsoft.Office.Interop.Word
         {
             get
             {
-                IEnumerable<InlineShape> shapes = Enumerable.Range(StartPos, EndPos - StartPos)
-                    .Where(i => Story.Cells[i].Ch == Story.PictureChar && Story.Cells[i].Tag is PictureData)
-                    .Select(i => new InlineShape(Story, (PictureData)Story.Cells[i].Tag));
-                return new InlineShapes(this, shapes);
+                Range r = Duplicate;
+                return new InlineShapes(r, () => Enumerable.Range(r.StartPos, r.EndPos - r.StartPos)
+                    .Where(i => r.Story.Cells[i].Ch == Story.PictureChar && r.Story.Cells[i].Tag is PictureData)
+                    .Select(i => new InlineShape(r.Story, (PictureData)r.Story.Cells[i].Tag)));
             }
         }
 

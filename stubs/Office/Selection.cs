@@ -143,8 +143,8 @@ namespace Microsoft.Office.Interop.Word
         private int StepVisible(int pos, int count, out int steps)
         {
             bool[] hidden = R.Story.Hidden();
-            // The caret cannot pass the final paragraph mark of the main text.
-            int len = R.Story.KeepsFinalMark ? Math.Max(hidden.Length - 1, 0) : hidden.Length;
+            // The caret cannot pass a story's last paragraph mark.
+            int len = hidden.Length > 0 && R.Story.Cells[hidden.Length - 1].Ch == Story.ParaChar ? hidden.Length - 1 : hidden.Length;
             steps = 0;
             while (count > 0)
             {

@@ -12,7 +12,7 @@ namespace Microsoft.Office.Interop.Word
     {
         private readonly Range scope;
 
-        internal InlineShapes(Range scope, IEnumerable<InlineShape> items) : base(items)
+        internal InlineShapes(Range scope, Func<IEnumerable<InlineShape>> items) : base(items)
         {
             this.scope = scope;
         }

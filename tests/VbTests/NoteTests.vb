@@ -24,29 +24,40 @@ Friend Module NoteText
 End Module
 
 Public Class NoteTests
+    ' After an insert the caret stands in the new note's text, before its paragraph mark, and that
+    ' paragraph is the one centred on the baseline.
+    Private Shared Sub CaretIsInCentredNote(e As Engine, note As Word.Range)
+        Assert.True(e.App.Selection.Range.InRange(note))
+        Assert.Equal(Word.WdBaselineAlignment.wdBaselineAlignCenter, note.ParagraphFormat.BaseLineAlignment)
+    End Sub
+
     ' E6: the second footnote is asked for from inside the first one's text, where the first
-    ' insertion leaves the caret, so it goes behind the first reference.
+    ' insertion leaves the caret, so it goes behind the first reference; typing goes into it.
     <Fact>
     Public Sub InsertFootNoteTwiceGivesTwoCircledFootnotes()
         Dim e As New Engine("abc", "def")
         e.Caret(1)
         e.Form.AddinInsertFootNote()
-        Assert.Equal(Word.WdStoryType.wdFootnotesStory, e.App.Selection.StoryType)
+        CaretIsInCentredNote(e, e.Doc.Footnotes(1).Range)
         e.Form.AddinInsertFootNote()
-        Assert.Equal("a{[fn 1]}[pic]{[fn 2]}[pic]bc" & vbLf & "def" & vbLf & "Footnotes:" & vbLf & "1. {[fn 1]}[pic]" & vbLf & "2. {[fn 2]}[pic]" & vbLf, Shape(e.Doc))
+        CaretIsInCentredNote(e, e.Doc.Footnotes(2).Range)
+        e.App.Selection.Range.InsertAfter("x")
+        Assert.Equal("a{[fn 1]}[pic]{[fn 2]}[pic]bc" & vbLf & "def" & vbLf & "Footnotes:" & vbLf & "1. {[fn 1]}[pic] " & vbLf & "2. {[fn 2]}[pic] x" & vbLf, Shape(e.Doc))
         Assert.Equal(3, e.Form.CircleNum.num)
-        Assert.Equal(Word.WdBaselineAlignment.wdBaselineAlignCenter, e.Doc.Footnotes(2).Range.ParagraphFormat.BaseLineAlignment)
     End Sub
 
-    ' E7
+    ' E7: the second endnote comes before the first.
     <Fact>
     Public Sub InsertEndNoteTwiceGivesTwoCircledEndnotes()
         Dim e As New Engine("abc", "def")
         e.Caret(5)
         e.Form.AddinInsertEndNote()
+        CaretIsInCentredNote(e, e.Doc.Endnotes(1).Range)
         e.Caret(1)
         e.Form.AddinInsertEndNote()
-        Assert.Equal("a{[en 1]}[pic]bc" & vbLf & "d{[en 2]}[pic]ef" & vbLf & "Endnotes:" & vbLf & "1. {[en 1]}[pic]" & vbLf & "2. {[en 2]}[pic]" & vbLf, Shape(e.Doc))
+        CaretIsInCentredNote(e, e.Doc.Endnotes(1).Range)
+        e.App.Selection.Range.InsertAfter("x")
+        Assert.Equal("a{[en 1]}[pic]bc" & vbLf & "d{[en 2]}[pic]ef" & vbLf & "Endnotes:" & vbLf & "1. {[en 1]}[pic] x" & vbLf & "2. {[en 2]}[pic] " & vbLf, Shape(e.Doc))
     End Sub
 
     <Fact>
@@ -80,7 +91,7 @@ Public Class NoteTests
         e.Call("CircleFootnotes")
         e.Form.prgsForm.Close()
         Assert.Equal("a{[fn 1]}[pic]bc" & vbLf & "d{[fn 2]}[pic]ef" & vbLf & "g{[fn 3]}[pic]hi" & vbLf & "Footnotes:" & vbLf &
-                     "1. {[fn 1]}[pic]" & vbLf & "2. {[fn 2]}[pic]" & vbLf & "3. {[fn 3]}[pic]" & vbLf, Shape(e.Doc))
+                     "1. {[fn 1]}[pic] " & vbLf & "2. {[fn 2]}[pic] " & vbLf & "3. {[fn 3]}[pic] " & vbLf, Shape(e.Doc))
     End Sub
 
     ' E9, with one endnote already circled: it keeps its drawings.
@@ -93,7 +104,7 @@ Public Class NoteTests
         Dim circled = Pics(e.Doc)
         e.Call("CircleEndnotes")
         e.Form.prgsForm.Close()
-        Assert.Equal("a{[en 1]}[pic]bc" & vbLf & "d{[en 2]}[pic]ef" & vbLf & "Endnotes:" & vbLf & "1. {[en 1]}[pic]" & vbLf & "2. {[en 2]}[pic]" & vbLf, Shape(e.Doc))
+        Assert.Equal("a{[en 1]}[pic]bc" & vbLf & "d{[en 2]}[pic]ef" & vbLf & "Endnotes:" & vbLf & "1. {[en 1]}[pic] " & vbLf & "2. {[en 2]}[pic] " & vbLf, Shape(e.Doc))
         Assert.Equal({circled(0), circled(1)}, {Pics(e.Doc)(1), Pics(e.Doc)(3)})
     End Sub
 
@@ -128,17 +139,23 @@ Public Class NoteTests
         Assert.False(e.Doc.ActiveWindow.View.ShowFieldCodes)
     End Sub
 
-    ' E14: the caret in the first footnote's text.
+    ' E14: a selection from the first note's text to the end of the second's deletes both notes with
+    ' their circled marks; the third becomes note 1.
     <Fact>
-    Public Sub NoteDelRemovesTheNoteWithItsCircledMark()
-        Dim e As New Engine("abc", "def")
-        e.Caret(1)
-        e.Form.AddinInsertFootNote()
-        e.Caret(e.Doc.Content.Text.IndexOf("d") + 1)
-        e.Form.AddinInsertFootNote()
-        e.Doc.Footnotes(1).Range.Select()
-        e.Form.AddinNoteDel()
-        Assert.Equal("abc" & vbLf & "d{[fn 1]}[pic]ef" & vbLf & "Footnotes:" & vbLf & "1. {[fn 1]}[pic]" & vbLf, Shape(e.Doc))
+    Public Sub NoteDelRemovesTheSelectedNotesWithTheirCircledMarks()
+        For Each endnotes In {False, True}
+            Dim e As New Engine("Alpha", "Beta", "Gamma")
+            For Each w In {"Alpha", "Beta", "Gamma"}
+                e.Caret(e.Doc.Content.Text.IndexOf(w) + w.Length)
+                If endnotes Then e.Form.AddinInsertEndNote() Else e.Form.AddinInsertFootNote()
+            Next
+            Dim sel = If(endnotes, e.Doc.Endnotes(1).Range, e.Doc.Footnotes(1).Range)
+            sel.End = If(endnotes, e.Doc.Endnotes(2).Range, e.Doc.Footnotes(2).Range).End
+            sel.Select()
+            e.Form.AddinNoteDel()
+            Dim k = If(endnotes, "en", "fn")
+            Assert.Equal("Alpha" & vbLf & "Beta" & vbLf & "Gamma{[" & k & " 1]}[pic]" & vbLf & If(endnotes, "Endnotes:", "Footnotes:") & vbLf & "1. {[" & k & " 1]}[pic] " & vbLf, Shape(e.Doc))
+        Next
     End Sub
 
     ' E15: from the circled reference's picture to the note and back before that picture.

@@ -45,7 +45,7 @@ Public Class SortTests
                              End Sub)
         Assert.Contains(Strings.msgSortFntCircledNumbersCompleted, RunGo(e, "AddinSortFntCircledNumbersGo"))
         Assert.Equal("{[fn 1]}[pic]a{[fn 2]}[pic]bc" & vbLf & "d{[fn 3]}[pic]ef" & vbLf & "g{{ NOTEREF _Ref1 \h |1}}[pic]hi" & vbLf & "Footnotes:" & vbLf &
-                     "1. {[fn 1]}[pic]" & vbLf & "2. {[fn 2]}[pic]" & vbLf & "3. {[fn 3]}[pic]" & vbLf, Shape(e.Doc))
+                     "1. {[fn 1]}[pic] " & vbLf & "2. {[fn 2]}[pic] " & vbLf & "3. {[fn 3]}[pic] " & vbLf, Shape(e.Doc))
         Assert.Empty(Pics(e.Doc).Intersect(before))
     End Sub
 
@@ -58,7 +58,7 @@ Public Class SortTests
         e.Doc.Range(3, e.Doc.Content.End).Select()
         Assert.Contains(Strings.msgSortEntCircledNumbersCompleted, RunGo(e, "AddinSortEntCircledNumbersGo"))
         Assert.Equal("{[en 1]}[pic]a{[en 2]}[pic]bc" & vbLf & "d{[en 3]}[pic]ef" & vbLf & "g{ NOTEREF _Ref1 \h |1}hi" & vbLf & "Endnotes:" & vbLf &
-                     "1. {[en 1]}[pic]" & vbLf & "2. {[en 2]}[pic]" & vbLf & "3. {[en 3]}[pic]" & vbLf, Shape(e.Doc))
+                     "1. {[en 1]}[pic] " & vbLf & "2. {[en 2]}[pic] " & vbLf & "3. {[en 3]}[pic] " & vbLf, Shape(e.Doc))
         Dim after = Pics(e.Doc)
         Assert.Equal({before(0), before(3)}, {after(0), after(3)})
         Assert.Empty({after(1), after(2), after(4), after(5)}.Intersect(before))
@@ -74,7 +74,7 @@ Public Class SortTests
         AnswerSortForm(True, Sub(f) f.chkRemoveCirclesInBatch.Checked = True)
         Assert.Contains(Strings.msgRemoveFntNumberCirclesCompleted, RunGo(e, "AddinSortFntCircledNumbersGo"))
         Assert.Equal("[fn 1]a[fn 2]bc" & vbLf & "d[fn 3]ef" & vbLf & "g{ NOTEREF _Ref1 \h |1}hi" & vbLf & "Footnotes:" & vbLf &
-                     "1. [fn 1]" & vbLf & "2. [fn 2]" & vbLf & "3. [fn 3]" & vbLf, Shape(e.Doc))
+                     "1. [fn 1] " & vbLf & "2. [fn 2] " & vbLf & "3. [fn 3] " & vbLf, Shape(e.Doc))
     End Sub
 
     ' Remove circles of the selected endnotes (the second and third): the first keeps its circles.
@@ -88,7 +88,7 @@ Public Class SortTests
         e.Doc.Range(3, e.Doc.Content.End).Select()
         Assert.Contains(Strings.msgRemoveEntNumberCirclesCompleted, RunGo(e, "AddinSortEntCircledNumbersGo"))
         Assert.Equal("{[en 1]}[pic]a[en 2]bc" & vbLf & "d[en 3]ef" & vbLf & "g{ NOTEREF _Ref1 \h |1}hi" & vbLf & "Endnotes:" & vbLf &
-                     "1. {[en 1]}[pic]" & vbLf & "2. [en 2]" & vbLf & "3. [en 3]" & vbLf, Shape(e.Doc))
+                     "1. {[en 1]}[pic] " & vbLf & "2. [en 2] " & vbLf & "3. [en 3] " & vbLf, Shape(e.Doc))
     End Sub
 
     ' A start other than 1 forces continuous numbering, from that start.
