@@ -23,8 +23,9 @@ Module ModuleMain
 
     Private Sub GenRegFile(ByVal curDir As String, ByVal vstoPath As String)
         Dim regPath As String = IO.Path.Combine(curDir, "WordAddin_NIC.reg")
-        ' False overwrites any earlier .reg file.
-        Using streamWriter As New IO.StreamWriter(regPath, False, System.Text.Encoding.UTF8)
+        ' False overwrites any earlier .reg file. Version 5.00 files are UTF-16, so a path with
+        ' Chinese folder names reaches the registry intact.
+        Using streamWriter As New IO.StreamWriter(regPath, False, System.Text.Encoding.Unicode)
             streamWriter.WriteLine("Windows Registry Editor Version 5.00")
             streamWriter.WriteLine()
             streamWriter.WriteLine("[HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\Word\Addins\WordAddin_NIC]")

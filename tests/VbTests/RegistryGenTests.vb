@@ -7,13 +7,15 @@ Public Class RegistryGenTests
     End Function
 
     <Fact>
-    Public Sub WritesBothAddinKeysPointingAtTheManifest()
-        Dim root = Path.Combine(Path.GetTempPath(), "rg" + Guid.NewGuid().ToString("N"))
+    Public Sub WritesBothAddinKeysPointingAtTheManifestInUtf16()
+        Dim root = Path.Combine(Path.GetTempPath(), "安装" + Guid.NewGuid().ToString("N"))
         Dim toolDir = Directory.CreateDirectory(Path.Combine(root, "RegistryGen")).FullName
         Dim vsto = Path.Combine(Directory.CreateDirectory(Path.Combine(root, "WordRibbon")).FullName, "WordAddin_NIC.vsto")
         File.WriteAllText(vsto, "<manifest/>")
         CallGenRegFile(toolDir, vsto)
-        Dim reg = File.ReadAllText(Path.Combine(toolDir, "WordAddin_NIC.reg"))
+        Dim bytes = File.ReadAllBytes(Path.Combine(toolDir, "WordAddin_NIC.reg"))
+        Assert.Equal("FF-FE", BitConverter.ToString(bytes, 0, 2))
+        Dim reg = Text.Encoding.Unicode.GetString(bytes)
         Dim manifest = """Manifest""=""file:///" + vsto.Replace("\", "/") + """"
         Assert.Contains("[HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\Word\Addins\WordAddin_NIC]", reg)
         Assert.Contains("[HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\Microsoft\Office\Word\Addins\WordAddin_NIC]", reg)
