@@ -224,6 +224,7 @@ namespace WordAddin_NIC
 				return "";
 			}
 			String nicAddinUrl = subkey.GetValue("AddinUrl").ToString();
+			subkey.Close();
 			if (nicAddinUrl.StartsWith("file:///"))
 			{
 				nicAddinUrl = nicAddinUrl.Substring("file:///".Length);
@@ -257,6 +258,7 @@ namespace WordAddin_NIC
 			p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden;
 			p.StartInfo.Arguments = "AddinWord";
 			p.Start();
+			p.Dispose();
 		}
 
 		public static Microsoft.Office.Interop.Word.Application app;
@@ -445,6 +447,7 @@ namespace WordAddin_NIC
 		/// <seealso class='IDTExtensibility2' />
 		public void OnDisconnection(Extensibility.ext_DisconnectMode disconnectMode, ref System.Array custom)
 		{
+			if (mf == null) return; // the form was never made: init failed or the ribbon never loaded
 			mf.DisposeAddin();
 			mf.Dispose();
 		}
