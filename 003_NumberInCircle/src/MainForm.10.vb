@@ -170,6 +170,8 @@ Partial Public Class MainForm
             End If
             aWdSel = Nothing
         Catch ex As Exception
+            ' The callers show the error.
+            Throw
         Finally
             ' Runs even after an error, so a progress form opened for a multi-note delete is
             ' always closed.

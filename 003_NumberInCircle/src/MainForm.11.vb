@@ -599,10 +599,10 @@ Partial Public Class MainForm
         If wpsVersion Then
             ' Custom undo records are used only at or above 12.0 for WPS and 15.0 for Word. Below
             ' those, edits are recorded as individual undo steps.
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
-        ElseIf String.Compare(wdObj.Version, "15.0") >= 0 Then
+        ElseIf Val(wdObj.Version) >= 15 Then
             wdObj.UndoRecord.EndCustomRecord()
         End If
         If activate Then ActivateWdObj(wdObj)
@@ -610,10 +610,10 @@ Partial Public Class MainForm
 
     Friend Sub AddinPreTadNoScreenUpdate(ByVal cmd As String)
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
-        ElseIf String.Compare(wdObj.Version, "15.0") >= 0 Then
+        ElseIf Val(wdObj.Version) >= 15 Then
             wdObj.UndoRecord.StartCustomRecord(cmd)
         End If
     End Sub
@@ -625,10 +625,10 @@ Partial Public Class MainForm
     Friend Sub AddinPostTad(Optional ByVal activate As Boolean = False)
         wdObj.ScreenUpdating = True
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
-        ElseIf String.Compare(wdObj.Version, "15.0") >= 0 Then
+        ElseIf Val(wdObj.Version) >= 15 Then
             wdObj.UndoRecord.EndCustomRecord()
         End If
         If activate Then wdObj.Activate()
@@ -639,10 +639,10 @@ Partial Public Class MainForm
     ''' </summary>
     Friend Sub AddinPreTad(ByVal cmd As String)
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
-        ElseIf String.Compare(wdObj.Version, "15.0") >= 0 Then
+        ElseIf Val(wdObj.Version) >= 15 Then
             wdObj.UndoRecord.StartCustomRecord(cmd)
         End If
         wdObj.ScreenUpdating = False
@@ -654,10 +654,10 @@ Partial Public Class MainForm
     ''' </summary>
     Friend Sub preTadNoOle(Optional ByVal cmd As String = "")
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
-        ElseIf String.Compare(wdObj.Version, "15.0") >= 0 Then
+        ElseIf Val(wdObj.Version) >= 15 Then
             wdObj.UndoRecord.StartCustomRecord(cmd)
         End If
         wdObj.ScreenUpdating = False
@@ -666,10 +666,10 @@ Partial Public Class MainForm
     Friend Sub postTadNoOle(Optional ByVal activate As Boolean = True)
         wdObj.ScreenUpdating = True
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
-        ElseIf String.Compare(wdObj.Version, "15.0") >= 0 Then
+        ElseIf Val(wdObj.Version) >= 15 Then
             wdObj.UndoRecord.EndCustomRecord()
         End If
         If activate Then ActivateWdObj(wdObj)

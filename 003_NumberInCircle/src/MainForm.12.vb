@@ -24,11 +24,11 @@ Partial Public Class MainForm
             ' A custom undo record needs WPS 12.0 or Word 15.0 and up. Below that, edits are not
             ' grouped into one undo step. The post routine must test the same condition so that
             ' Start and End stay paired.
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
         Else
-            If String.Compare(wdObj.Version, "15.0") >= 0 Then
+            If Val(wdObj.Version) >= 15 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
         End If
@@ -36,11 +36,11 @@ Partial Public Class MainForm
 
     Friend Sub postTadNoScreenUpdate(Optional ByVal activate As Boolean = True)
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
         Else
-            If String.Compare(wdObj.Version, "15.0") >= 0 Then
+            If Val(wdObj.Version) >= 15 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
         End If
@@ -55,11 +55,11 @@ Partial Public Class MainForm
     Friend Sub preTad(Optional ByVal cmd As String = "")
         OleMessageFilter.Register()
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
         Else
-            If String.Compare(wdObj.Version, "15.0") >= 0 Then
+            If Val(wdObj.Version) >= 15 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
         End If
@@ -71,11 +71,11 @@ Partial Public Class MainForm
         ' the record ends.
         wdObj.ScreenUpdating = True
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
         Else
-            If String.Compare(wdObj.Version, "15.0") >= 0 Then
+            If Val(wdObj.Version) >= 15 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
         End If
@@ -86,11 +86,11 @@ Partial Public Class MainForm
     Friend Sub preTadNoSetPopUpAllowed(Optional ByVal cmd As String = "")
         OleMessageFilter.Register()
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
         Else
-            If String.Compare(wdObj.Version, "15.0") >= 0 Then
+            If Val(wdObj.Version) >= 15 Then
                 wdObj.UndoRecord.StartCustomRecord(cmd)
             End If
         End If
@@ -100,11 +100,11 @@ Partial Public Class MainForm
     Friend Sub postTadNoSetPopUpAllowed(Optional ByVal activate As Boolean = True)
         wdObj.ScreenUpdating = True
         If wpsVersion Then
-            If String.Compare(wdObj.Version, "12.0") >= 0 Then
+            If Val(wdObj.Version) >= 12 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
         Else
-            If String.Compare(wdObj.Version, "15.0") >= 0 Then
+            If Val(wdObj.Version) >= 15 Then
                 wdObj.UndoRecord.EndCustomRecord()
             End If
         End If
@@ -236,9 +236,8 @@ Partial Public Class MainForm
             delRng4CircledNum = False
             postTad(False)
         End Try
-        ' There is no Nothing check here, because SortSeqCircledNumbers shows the progress form
-        ' before any work, with a fixed maximum.
-        prgsForm.Close()
+        ' The progress form is missing when the sort failed before showing it, e.g. with no document.
+        If Not IsNothing(prgsForm) Then prgsForm.Close()
         DisposeFormAndEmptySpace(prgsForm)
         TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         ActivateWdObj2(wdObj)
@@ -451,10 +450,13 @@ Partial Public Class MainForm
                 wView.ShowFieldCodes = True
                 startedToShowFieldCodes = True
             End If
-            SortSeqCircledNumbersGo()
-            If startedToShowFieldCodes Then
-                wView.ShowFieldCodes = False
-            End If
+            Try
+                SortSeqCircledNumbersGo()
+            Finally
+                If startedToShowFieldCodes Then
+                    wView.ShowFieldCodes = False
+                End If
+            End Try
         End With
     End Sub
     Private Sub MergeSameEndnotesGo()
@@ -481,20 +483,23 @@ Partial Public Class MainForm
         prgsForm.TopMost = True
 
         Dim wView = wdObj.ActiveWindow.View
-        ' Field codes are switched on for the sort steps. They are switched off again only if this
-        ' routine turned them on, so the user's own view setting is kept.
+        ' Field codes are switched on for the sort steps. They are switched off again, after a failed
+        ' step too, only if this routine turned them on, so the user's own view setting is kept.
         If Not wView.ShowFieldCodes Then
             wView.ShowFieldCodes = True
             startedToShowFieldCodes = True
         End If
-        ' Order matters. Note numbers are sorted first, then the Cr pass, then baseline alignment
-        ' over the result.
-        SortEntCircledNumbersGo()
-        SortEntCircledNumbersCrGo()
-        SetEntBaseLineAlignmentCenter()
-        If startedToShowFieldCodes Then
-            wView.ShowFieldCodes = False
-        End If
+        Try
+            ' Order matters. Note numbers are sorted first, then the Cr pass, then baseline alignment
+            ' over the result.
+            SortEntCircledNumbersGo()
+            SortEntCircledNumbersCrGo()
+            SetEntBaseLineAlignmentCenter()
+        Finally
+            If startedToShowFieldCodes Then
+                wView.ShowFieldCodes = False
+            End If
+        End Try
 
     End Sub
     Private Sub RemoveEntNumbersCircles()
@@ -518,11 +523,14 @@ Partial Public Class MainForm
             wView.ShowFieldCodes = True
             startedToShowFieldCodes = True
         End If
-        RemoveEntNumbersCirclesGo()
-        RemoveEntNumbersCrCirclesGo()
-        If startedToShowFieldCodes Then
-            wView.ShowFieldCodes = False
-        End If
+        Try
+            RemoveEntNumbersCirclesGo()
+            RemoveEntNumbersCrCirclesGo()
+        Finally
+            If startedToShowFieldCodes Then
+                wView.ShowFieldCodes = False
+            End If
+        End Try
     End Sub
 
     Private Sub RemoveFntNumbersCircles()
@@ -546,11 +554,14 @@ Partial Public Class MainForm
             wView.ShowFieldCodes = True
             startedToShowFieldCodes = True
         End If
-        RemoveFntNumbersCirclesGo()
-        RemoveFntNumbersCrCirclesGo()
-        If startedToShowFieldCodes Then
-            wView.ShowFieldCodes = False
-        End If
+        Try
+            RemoveFntNumbersCirclesGo()
+            RemoveFntNumbersCrCirclesGo()
+        Finally
+            If startedToShowFieldCodes Then
+                wView.ShowFieldCodes = False
+            End If
+        End Try
     End Sub
     Private Sub SortFntCircledNumbers()
         Dim startedToShowFieldCodes As Boolean
@@ -573,12 +584,15 @@ Partial Public Class MainForm
             wView.ShowFieldCodes = True
             startedToShowFieldCodes = True
         End If
-        SortFntCircledNumbersGo()
-        SortFntCircledNumbersCrGo()
-        SetFntBaseLineAlignmentCenter()
-        If startedToShowFieldCodes Then
-            wView.ShowFieldCodes = False
-        End If
+        Try
+            SortFntCircledNumbersGo()
+            SortFntCircledNumbersCrGo()
+            SetFntBaseLineAlignmentCenter()
+        Finally
+            If startedToShowFieldCodes Then
+                wView.ShowFieldCodes = False
+            End If
+        End Try
 
     End Sub
 

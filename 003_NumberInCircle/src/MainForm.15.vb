@@ -556,7 +556,9 @@ Partial Public Class MainForm
     Private Function IsFileInImageFormat(ByVal fileName As String) As Boolean
         Dim imgFormat As Imaging.ImageFormat
         Try
-            imgFormat = System.Drawing.Image.FromFile(fileName).RawFormat
+            Using img As System.Drawing.Image = System.Drawing.Image.FromFile(fileName)
+                imgFormat = img.RawFormat
+            End Using
         Catch ex As Exception
             Return False
         End Try

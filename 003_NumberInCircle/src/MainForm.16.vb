@@ -258,10 +258,10 @@ Partial Public Class MainForm
     End Sub
 
     Friend Sub EditRefs()
-        bEditRefsNoNew = True
+        bEditRefsNoNew = False
     End Sub
     Friend Sub EditRefsNoNew()
-        bEditRefsNoNew = False
+        bEditRefsNoNew = True
     End Sub
 
 #End Region
@@ -484,9 +484,8 @@ Partial Public Class MainForm
             delRng4CircledNum = False '为考虑有自动加环号的情况
             AddinPostTad(False)
         End Try
-        ' Unlike the two circle procedures, there is no IsNothing check here, so
-        ' SortSeqCircledNumbers must leave prgsForm set even when it fails.
-        prgsForm.Close()
+        ' The progress form is missing when the sort failed before showing it, e.g. with no document.
+        If Not IsNothing(prgsForm) Then prgsForm.Close()
         '不用Form的Dispose是因为Form的Dispose不会自动置为Nothing，Form的Dispose不像
         'Form的IsDisposed那样自动从True变False，即使想连续多次执行Dispose，第2次运行也会报错：现在产生的报错为空引用窗口。
         DisposeFormAndEmptySpace(prgsForm)

@@ -440,9 +440,8 @@ Partial Public Class MainForm
 
         Dim prodVer As String
         prodVer = GetProdVer()
-        ' Versions are compared as strings, character by character, not numerically. For example,
-        ' "1.10" > "1.9" is False because '1' sorts before '9'.
-        If newestVersion > prodVer Then
+        ' Versions are compared part by part as numbers, so "1.10" is newer than "1.9".
+        If New Version(newestVersion) > New Version(prodVer) Then
             If Me.TadShowMsg(My.Resources.TadStrings.msgVersionCurrent + prodVer + vbCrLf + My.Resources.TadStrings.msgVersionNewest + newestVersion + vbCrLf + vbCrLf + My.Resources.TadStrings.msgVersionIfUpdateOrNot, My.Resources.TadStrings.msgConfirm, MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk, Nothing) = DialogResult.Yes Then
                 ' The old updater is deleted before the download dialog opens.
                 DeleteUpdater2()

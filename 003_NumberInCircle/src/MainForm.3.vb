@@ -315,6 +315,8 @@ Partial Public Class MainForm
             answer = answerReader.ReadToEnd()
             Dim verPos As Integer = answer.IndexOf("NIC_Ver")
             If verPos = -1 Then
+                answerReader.Close()
+                webResp.Close()
                 Return ""
             End If
             Dim startPos As Integer = answer.IndexOf(">", verPos) + 1

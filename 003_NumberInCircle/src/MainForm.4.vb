@@ -190,15 +190,22 @@ Partial Public Class MainForm
     ''' Takes Object so it fits ParameterizedThreadStart.
     ''' </summary>
     Private Sub ThreadDeleteUpdater(updaterPath As Object)
-        If File.Exists(updaterPath.ToString()) Then
-            File.Delete(updaterPath.ToString())
-        End If
+        ' A file still locked or running stays until a later start; an error here would end the program.
+        Try
+            If File.Exists(updaterPath.ToString()) Then
+                File.Delete(updaterPath.ToString())
+            End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     Private Sub ThreadDeleteVstorInst(vstorInstPath As Object)
-        If File.Exists(vstorInstPath.ToString()) Then
-            File.Delete(vstorInstPath.ToString())
-        End If
+        Try
+            If File.Exists(vstorInstPath.ToString()) Then
+                File.Delete(vstorInstPath.ToString())
+            End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     Private Sub DeleteUpdater()

@@ -438,6 +438,7 @@ Partial Public Class MainForm
 		g.ReleaseHdc()
 		g.Dispose()
 		m.Dispose()
+		bitmp.Dispose() : sb.Dispose() : font.Dispose() : pen.Dispose()
 		if delRng4CircledNum then rng.Delete()
 		Dim ils As Microsoft.Office.Interop.Word.InlineShapes
 		ils = rng.InlineShapes
@@ -606,6 +607,7 @@ Partial Public Class MainForm
         g.ReleaseHdc()
         g.Dispose()
         m.Dispose()
+        bitmp.Dispose() : font.Dispose() : pen.Dispose()
         If delRng4CircledNum Then rng.Delete()
         Dim ils As Microsoft.Office.Interop.Word.InlineShapes
         ils = rng.InlineShapes

@@ -161,6 +161,7 @@ Partial Public Class MainForm
         ' Disposing the metafile finishes writing tempFile, which must happen before AddPicture
         ' reads it.
         mf1.Dispose()
+        bitmap.Dispose() : SB.Dispose() : mFont.Dispose() : myPen.Dispose()
 
         ' When set, the range is cleared so the picture replaces it instead of being inserted
         ' beside it.
@@ -332,6 +333,7 @@ Partial Public Class MainForm
         gg.ReleaseHdc()
         gg.Dispose()
         mf1.Dispose()
+        bitmap.Dispose() : mFont.Dispose() : myPen2.Dispose()
 
         If delRng4CircledNum Then rng.Delete()
 
@@ -455,6 +457,7 @@ Partial Public Class MainForm
         gg.ReleaseHdc()
         gg.Dispose()
         mf1.Dispose()
+        bitmap.Dispose() : SB.Dispose() : myPen.Dispose()
 
 
         If delRng4CircledNum Then rng.Delete()
@@ -512,6 +515,7 @@ Partial Public Class MainForm
 
             g.DrawString(num, mFont, New SolidBrush(c2), New PointF(fx + mr, fy + md), StringFormat.GenericTypographic)
         End If
+        mFont.Dispose()
     End Sub
 
     Private Sub UpdateParams3Digits2SS(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean, superScriptLoc As Integer, aa As Single)

@@ -49,6 +49,7 @@ Partial Public Class MainForm
             f = GetFont(boldNormal, fontName, fs)
             g.DrawString(num, f, New SolidBrush(c2), New PointF(fx + mr, fy + md), System.Drawing.StringFormat.GenericTypographic)
         End If
+        f.Dispose()
     End Sub
 
     Private Sub UpdateParams3Digits2(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean)
@@ -226,6 +227,7 @@ Partial Public Class MainForm
         ' The EMF at picPath is complete only after the metafile is disposed, so this must come
         ' before AddPicture reads the file.
         m.Dispose()
+        bmp.Dispose() : p.Dispose()
         ' The range is deleted first only when both flags are set.
         If delRng4CircledNum AndAlso wpsVersion Then
             rng.Delete()
@@ -356,6 +358,7 @@ Partial Public Class MainForm
         gBmp.ReleaseHdc()
         gBmp.Dispose()
         m.Dispose()
+        bmp.Dispose() : br.Dispose() : p.Dispose()
         ' Unlike the other variants, this deletes the range whenever delRng4CircledNum is set,
         ' whatever wpsVersion is.
         If delRng4CircledNum Then
@@ -469,6 +472,7 @@ Partial Public Class MainForm
         gBmp.ReleaseHdc()
         gBmp.Dispose()
         m.Dispose()
+        bmp.Dispose() : p.Dispose()
         If delRng4CircledNum AndAlso wpsVersion Then
             rng.Delete()
         End If
@@ -534,7 +538,7 @@ Partial Public Class MainForm
         ks = dicFontSize.Keys
         ' Named sizes are looked up in the dictionary. Anything else goes through VB's
         ' string-to-Single conversion, which throws for text that is neither a key nor a number.
-        If ks.Contains(fontSize) Then
+        If ks.Contains(Trim(fontSize)) Then
             fz = dicFontSize(Trim(fontSize))
         Else
             fz = Trim(fontSize)

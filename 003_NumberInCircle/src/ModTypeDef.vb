@@ -364,7 +364,7 @@ Public Module ModTypeDef
     Public Class Win32
         Public Const ULW_COLORKEY As Integer = 1
         Public Const ULW_ALPHA As Integer = 2
-        Public Const ULW_OPAQUE As Integer = 2
+        Public Const ULW_OPAQUE As Integer = 4
         Public Const AC_SRC_OVER As Byte = 0
         ''' <summary>
         ''' With AC_SRC_ALPHA the source bitmap's per-pixel alpha is used, and its colour channels

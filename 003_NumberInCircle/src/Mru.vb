@@ -443,16 +443,16 @@ Public Class Mru
         Next
     End Sub
     ''' <summary>
-    ''' Builds the default tree used on first run. Children are matched by name during the merge, so
-    ''' the names here decide which earlier settings can be carried over. Only one TemplateSetup is
+    ''' Builds the default tree used on first run. Children are matched by name during the merge,
+    ''' and an earlier setting with no default here is copied as it is. Only one TemplateSetup is
     ''' created; any further ones come from the earlier file.
     ''' </summary>
     Private Sub CreateXElem4Mru()
         Dim defaultSetup As New TemplateSetup
         Dim templateSetups As XElement
         Dim node As XElement
-        ' An element absent from this tree cannot receive a value from the earlier file, and its
-        ' setter fails when called.
+        ' The setter of an element absent from this tree fails when called, unless an earlier file
+        ' brought the element.
         mruXElem = New XElement("MRU", _
                                 New XElement("SerialNumber", ""), _
                                 New XElement("EmailTC", ""), _
@@ -475,6 +475,19 @@ Public Class Mru
                                 New XElement("QuickScrollDoc", False), _
                                 New XElement("CircleNum", New XElement("num", 1D), New XElement("superScript", False), New XElement("autoIncre", True), _
                                              New XElement("noNum", False), New XElement("seqField", False), New XElement("seqName", "CirNum")), _
+                                New XElement("PicItems"), _
+                                New XElement("RefFormatSimplified", False), _
+                                New XElement("NavSelectOn", False), _
+                                New XElement("LockAspectOn", False), _
+                                New XElement("RSCount", 0), _
+                                New XElement("PicSize", New XElement("height", 0D), New XElement("width", 0D)), _
+                                New XElement("ChangePicHeight", False), _
+                                New XElement("ChangePicWidth", False), _
+                                New XElement("AutoChangePicSize", False), _
+                                CreateXElem4ThreeLineTabSetup(New ThreeLineTable), _
+                                New XElement("ParaDelSpaces", New XElement("halfWidthSpace", False), New XElement("fullWidthSpace", False), New XElement("nonBreakSpace", False)), _
+                                New XElement("ParaClear", New XElement("space", 0), New XElement("emptyPara", 0), New XElement("punc", 0), New XElement("alphaNumeric", 0)), _
+                                New XElement("RSHeadingNames"), _
                                 New XElement("ThesisTemplateSetups", New XAttribute("CurTemplateSetupID", 0))) 'End of New XElement, the last comma is not allowed.
 
         'Add the default toSetup for build in template.
@@ -485,9 +498,9 @@ Public Class Mru
     End Sub
     ''' <summary>
     ''' Copies the settings of an earlier install into the freshly built default tree. Elements are
-    ''' matched by name, not by position, so the current tree decides which settings exist. Every
-    ''' attribute of prevXElem and every singly occurring child must already exist in curXElem;
-    ''' otherwise the lookup returns Nothing and the next access throws.
+    ''' matched by name, not by position, and a singly occurring child that curXElem lacks is copied
+    ''' over as it is. Every attribute of prevXElem must already exist in curXElem; otherwise the
+    ''' lookup returns Nothing and the next access throws.
     ''' </summary>
     Private Sub InitMruXElemWithPrevRecur(ByRef prevXElem As XElement, ByRef curXElem As XElement)
         Dim prevXAttr As XAttribute
@@ -540,7 +553,7 @@ Public Class Mru
             Else
                 For Each prevChild In prevXElem.Elements
                     curChild = curXElem.Element(prevChild.Name)
-                    InitMruXElemWithPrevRecur(prevChild, curChild)
+                    If IsNothing(curChild) Then curXElem.Add(prevChild) Else InitMruXElemWithPrevRecur(prevChild, curChild)
                 Next
             End If
         Else
@@ -656,6 +669,7 @@ Public Class Mru
         ttSetup.caption = "科技报告 GB/T 7713.3"
     End Sub
     Friend Sub InitSetupVars4UserTS(ByRef ttSetup As TemplateSetup, tsCaption As String)
+        ttSetup.caption = tsCaption
         InitThesisFootNotes(ttSetup.thesisFootNotes)
     End Sub
     ''' <summary>

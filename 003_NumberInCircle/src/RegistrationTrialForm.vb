@@ -1315,7 +1315,7 @@ Public Class RegistrationTrialForm
 
     Private Sub LinkLabel2_LinkClicked(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel2.LinkClicked
         If MainForm.enVersion Then
-            Process.Start("https://www.studio.example/prod_nic/ch/videos/tutorials.html")
+            Process.Start("https://www.studio.example/prod_nic/en/videos/tutorials.html")
         Else
             Process.Start("https://www.studio.example/prod_nic/ch/videos/tutorials.html")
         End If

@@ -16,6 +16,30 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub AFreshFileTakesTheRecentFilesAndEverySettingAndANewVersionKeepsThem()
+        Dim e As New Engine()
+        Dim mru = e.Form.mruObj
+        Using menu As New ToolStripMenuItem()
+            For i = 1 To 10
+                menu.DropDownItems.Add(New ToolStripMenuItem() With {.Enabled = False})
+            Next
+            mru.AddMenuItems("a.png", menu)
+        End Using
+        e.Call("UpdateMru")
+        mru.UpdateMruXmlFileFigureSize(New PictureSize With {.height = 2D, .width = 3D}, True, False, True)
+        mru.UpdateMruXmlFileParaClear(New ParaClear With {.punc = 4})
+        ' A newer version's first start, beside this one, carries over the single recent file as well.
+        Dim newer = New Mru(Path.Combine(Directory.CreateDirectory(Path.Combine(e.MruDir, "..", "2.2.9.0")).FullName, "mru_nic.xdat"), 10)
+        Assert.Equal("a.png", newer.mruQue.Single().Name)
+        Assert.Equal("3", newer.mruXElem.Element("PicSize").Element("width").Value)
+        Assert.Equal("4", newer.mruXElem.Element("ParaClear").Element("punc").Value)
+        ' A user's own template setup takes the caption it is given.
+        Dim own As New TemplateSetup
+        mru.InitSetupVars4UserTS(own, "mine")
+        Assert.Equal("mine", own.caption)
+    End Sub
+
+    <Fact>
     Public Sub SerialPatternsTellPurchaseCodesFromTrialCodes()
         Dim e As New Engine()
         Dim purch = Function(sn As String) CBool(e.Call("ChkPattern4PurchSN", sn))
