@@ -40,9 +40,7 @@ namespace WordAddin_NIC
 		/// <seealso class='IDTExtensibility2' />
 		public void OnConnection(object application, Extensibility.ext_ConnectMode connectMode, object addInInst, ref Array custom)
 		{
-			app = ((Microsoft.Office.Interop.Word.Application)(application));
-			
-			return;
+			app = (Microsoft.Office.Interop.Word.Application)application;
 		}
 
 		public string GetCustomUI(string ribbonID)
@@ -153,13 +151,14 @@ namespace WordAddin_NIC
 		{
 			try
 			{
-				String ApplicationFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
-				string cfgFolder = System.IO.Path.Combine(ApplicationFolder, "QuateVia\\NumberInCircle", "2.2.8.0");
+				String applicationFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
+				string cfgFolder = System.IO.Path.Combine(applicationFolder, "QuateVia\\NumberInCircle", "2.2.8.0");
 				string nicDir = GetNICdirFromRegistry();
-				mf = new MainForm(nicDir, cfgFolder, false, app, ribbon);			}
-			catch (System.Exception r)
+				mf = new MainForm(nicDir, cfgFolder, false, app, ribbon);
+			}
+			catch (System.Exception e)
 			{
-				MessageBox.Show(r.Message);
+				MessageBox.Show(e.Message);
 			}
 		}
 
@@ -188,9 +187,9 @@ namespace WordAddin_NIC
 					ribbon.InvalidateControl("rbStartAddin");
 				}
 			}
-			catch (System.Exception r)
+			catch (System.Exception e)
 			{
-				MessageBox.Show(r.Message);
+				MessageBox.Show(e.Message);
 			}
 		}
 
@@ -309,7 +308,7 @@ namespace WordAddin_NIC
 
 		public bool RibbonControl_GetEnabled(Office.IRibbonControl rc)
 		{
-			return enableCtrls ? true : false;
+			return enableCtrls;
 		}
 
 		public string RibbonControl_GetSupertip(Office.IRibbonControl rc)
@@ -351,7 +350,7 @@ namespace WordAddin_NIC
 			switch(rc.Id)
 				{
 				case "rbStartAddin":
-					return addinStarted ? false : true;
+					return !addinStarted;
 			}
 			return true;
 		}
