@@ -1,4 +1,4 @@
-// The Word add-in's jobs, each driven through Connect the way Word drives it.
+// The Word add-in, driven through Connect the way Word drives it.
 using System;
 using System.IO;
 using System.Linq;

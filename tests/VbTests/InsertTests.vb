@@ -1,4 +1,4 @@
-' E1 to E5: circled numbers at the caret, around a selection, in batches; the options, setup and
+' Circled numbers at the caret, around a selection, in batches; the options, setup and
 ' insertion forms. The pictures' files are empty here (libgdiplus records no EMF), so sizes come
 ' from the code's own sizing.
 Public Class InsertTests

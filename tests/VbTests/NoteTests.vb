@@ -31,7 +31,7 @@ Public Class NoteTests
         Assert.Equal(Word.WdBaselineAlignment.wdBaselineAlignCenter, note.ParagraphFormat.BaseLineAlignment)
     End Sub
 
-    ' E6: the second footnote is asked for from inside the first one's text, where the first
+    ' The second footnote is asked for from inside the first one's text, where the first
     ' insertion leaves the caret, so it goes behind the first reference; typing goes into it.
     <Fact>
     Public Sub InsertFootNoteTwiceGivesTwoCircledFootnotes()
@@ -46,7 +46,7 @@ Public Class NoteTests
         Assert.Equal(3, e.Form.CircleNum.num)
     End Sub
 
-    ' E7: the second endnote comes before the first.
+    ' The second endnote comes before the first.
     <Fact>
     Public Sub InsertEndNoteTwiceGivesTwoCircledEndnotes()
         Dim e As New Engine("abc", "def")
@@ -84,7 +84,7 @@ Public Class NoteTests
         Assert.Equal("abc" & vbLf, Shape(e.Doc))
     End Sub
 
-    ' E8: the routine behind the licence gate, on three plain footnotes.
+    ' The routine behind the licence gate, on three plain footnotes.
     <Fact>
     Public Sub CircleFootnotesCirclesEveryFootnoteNumber()
         Dim e = WithPlainFootnotes(False)
@@ -94,7 +94,7 @@ Public Class NoteTests
                      "1. {[fn 1]}[pic] " & vbLf & "2. {[fn 2]}[pic] " & vbLf & "3. {[fn 3]}[pic] " & vbLf, Shape(e.Doc))
     End Sub
 
-    ' E9, with one endnote already circled: it keeps its drawings.
+    ' Circle endnotes, with one endnote already circled: it keeps its drawings.
     <Fact>
     Public Sub CircleEndnotesCirclesThePlainEndnoteNumbers()
         Dim e As New Engine("abc", "def")
@@ -129,7 +129,6 @@ Public Class NoteTests
         Assert.Equal(before, Shape(e.Doc))
     End Sub
 
-    ' E13
     <Fact>
     Public Sub ToggleFieldCodesFlipsTheView()
         Dim e As New Engine("abc")
@@ -139,7 +138,7 @@ Public Class NoteTests
         Assert.False(e.Doc.ActiveWindow.View.ShowFieldCodes)
     End Sub
 
-    ' E14: a selection from the first note's text to the end of the second's deletes both notes with
+    ' A selection from the first note's text to the end of the second's deletes both notes with
     ' their circled marks; the third becomes note 1.
     <Fact>
     Public Sub NoteDelRemovesTheSelectedNotesWithTheirCircledMarks()
@@ -158,7 +157,7 @@ Public Class NoteTests
         Next
     End Sub
 
-    ' E15: from the circled reference's picture to the note and back before that picture.
+    ' From the circled reference's picture to the note and back before that picture.
     <Fact>
     Public Sub NoteJumpGoesToTheNoteAndBack()
         Dim e As New Engine("abc", "def")

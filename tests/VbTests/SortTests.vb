@@ -36,7 +36,7 @@ Public Class SortTests
         End Using
     End Function
 
-    ' E10: every circled mark is drawn again; the cross-reference gets its circle showing 1.
+    ' Every circled mark is drawn again; the cross-reference gets its circle showing 1.
     <Fact>
     Public Sub FootnoteSortRedrawsTheCircledMarksInOrder()
         Dim e = OutOfOrder(False)
@@ -49,7 +49,7 @@ Public Class SortTests
         Assert.Empty(Pics(e.Doc).Intersect(before))
     End Sub
 
-    ' E11, over the notes of the selection (the second and third).
+    ' Endnote sort, over the notes of the selection (the second and third).
     <Fact>
     Public Sub EndnoteSortOfASelectionRedrawsItsMarks()
         Dim e = OutOfOrder(True)
@@ -127,7 +127,7 @@ Public Class SortTests
         Assert.Equal(before, Shape(e.Doc))
     End Sub
 
-    ' Circled SEQ numbers (E1 with a SEQ field) behind "a", "g", then "d".
+    ' Circled SEQ numbers behind "a", "g", then "d".
     Private Shared Function SeqNumbers() As Engine
         Dim e As New Engine("abc", "def", "ghi")
         e.Form.CircleNum.seqField = True
@@ -138,7 +138,6 @@ Public Class SortTests
         Return e
     End Function
 
-    ' E12
     <Fact>
     Public Sub SeqSortRedrawsTheCircledSeqNumbers()
         Dim e = SeqNumbers()

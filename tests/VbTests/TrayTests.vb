@@ -1,6 +1,6 @@
 Imports Tad = NumberInCircle.My.Resources.TadStrings
 
-' The tray menu's jobs (N2-N9), its items clicked on a MainForm made by the ribbon constructor; the
+' The tray menu's items, clicked on a MainForm made by the ribbon constructor; the
 ' licence state is left as the gate left it (nothing granted).
 Public Class TrayTests
     ' Runs act on the test's thread once a modal form of type T is up, before anything answers it.
