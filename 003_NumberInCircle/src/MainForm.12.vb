@@ -146,7 +146,7 @@ Partial Public Class MainForm
     Friend Sub CommitCircleEndnotes()
         Dim Msg As String
         Dim info As Object
-        Dim MsgBoxStyle As String
+        Dim caption As String
         If Not Registered AndAlso Not RegWhileTryIt Then
             info = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
             TadShowMsg(My.Resources.TadStrings.msgFunctionActiveAfterRegistered, info, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
@@ -156,10 +156,10 @@ Partial Public Class MainForm
             preTad("NIC_CircleEndnotes")
             CircleEndnotes()
             Msg = My.Resources.TadStrings.msgCircleEndnotesCompleted
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
         Catch ex As Exception
             Msg = ex.Message
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         Finally
             ' This is in Finally so the undo record closes and redraw returns even if circling
             ' throws. It passes False because activation happens later, after the message box.
@@ -170,12 +170,12 @@ Partial Public Class MainForm
         ' prompt.
         If IsNothing(prgsForm) Then
             Msg = My.Resources.TadStrings.msgCircleEndnotesNoEndnote
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         Else
             prgsForm.Close()
             DisposeFormAndEmptySpace(prgsForm)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         End If
         ActivateWdObj2(wdObj)
     End Sub
@@ -183,7 +183,7 @@ Partial Public Class MainForm
     Friend Sub CommitCircleFootnotes()
         Dim Msg As String
         Dim info As Object
-        Dim MsgBoxStyle As String
+        Dim caption As String
         If Not Registered AndAlso Not RegWhileTryIt Then
             info = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
             TadShowMsg(My.Resources.TadStrings.msgFunctionActiveAfterRegistered, info, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
@@ -193,30 +193,29 @@ Partial Public Class MainForm
             preTad("NIC_CircleFootnotes")
             CircleFootnotes()
             Msg = My.Resources.TadStrings.msgCircleFootnotesCompleted
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
         Catch ex As Exception
             Msg = ex.Message
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         Finally
             postTad(False)
         End Try
         If IsNothing(prgsForm) Then
             Msg = My.Resources.TadStrings.msgCircleFootnotesNoFootnote
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         Else
             prgsForm.Close()
             DisposeFormAndEmptySpace(prgsForm)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         End If
         ActivateWdObj2(wdObj)
     End Sub
 
     Friend Sub CommitSortSeqCircledNumbers()
-        Dim e As Exception
         Dim Msg As String
         Dim info As Object
-        Dim MsgBoxStyle As String
+        Dim caption As String
         If Not Registered AndAlso Not RegWhileTryIt Then
             info = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
             TadShowMsg(My.Resources.TadStrings.msgFunctionActiveAfterRegistered, info, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
@@ -227,11 +226,10 @@ Partial Public Class MainForm
             delRng4CircledNum = True
             SortSeqCircledNumbers()
             Msg = My.Resources.TadStrings.msgSortSeqCircledNumbersCompleted1
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
         Catch ex As Exception
-            e = ex
-            Msg = e.Message
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+            Msg = ex.Message
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         Finally
             delRng4CircledNum = False
             postTad(False)
@@ -239,13 +237,13 @@ Partial Public Class MainForm
         ' The progress form is missing when the sort failed before showing it, e.g. with no document.
         If Not IsNothing(prgsForm) Then prgsForm.Close()
         DisposeFormAndEmptySpace(prgsForm)
-        TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+        TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         ActivateWdObj2(wdObj)
     End Sub
 
     Friend Sub CommitSortEntCircledNumbers()
         Dim Msg As String
-        Dim MsgBoxStyle As String
+        Dim caption As String
         ' Unlike the circle and sequence commands, this path has no registration check.
         Try
             preTad("NIC_SortEntCircledNumbers")
@@ -261,29 +259,29 @@ Partial Public Class MainForm
                 SortEntCircledNumbers()
                 Msg = My.Resources.TadStrings.msgSortEntCircledNumbersCompleted
             End If
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
         Catch ex As Exception
             Msg = ex.Message
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         Finally
             delRng4CircledNum = False
             postTad(False)
         End Try
         If IsNothing(prgsForm) Then
             Msg = My.Resources.TadStrings.msgSortCircledNumbersNoEndnote
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         Else
             prgsForm.Close()
             DisposeFormAndEmptySpace(prgsForm)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         End If
         ActivateWdObj2(wdObj)
     End Sub
 
     Friend Sub CommitSortFntCircledNumbers()
         Dim Msg As String
-        Dim MsgBoxStyle As String
+        Dim caption As String
         Try
             preTad("NIC_SortFntCircledNumbers")
             SetFntNumberingRule()
@@ -295,22 +293,22 @@ Partial Public Class MainForm
                 SortFntCircledNumbers()
                 Msg = My.Resources.TadStrings.msgSortFntCircledNumbersCompleted
             End If
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgInfoWPS, My.Resources.TadStrings.msgInfoWord)
         Catch ex As Exception
             Msg = ex.Message
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         Finally
             delRng4CircledNum = False
             postTad(False)
         End Try
         If IsNothing(prgsForm) Then
             Msg = My.Resources.TadStrings.msgSortCircledNumbersNoFootnote
-            MsgBoxStyle = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            caption = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         Else
             prgsForm.Close()
             DisposeFormAndEmptySpace(prgsForm)
-            TadShowMsg(Msg, MsgBoxStyle, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            TadShowMsg(Msg, caption, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         End If
         ActivateWdObj2(wdObj)
     End Sub
@@ -436,12 +434,10 @@ Partial Public Class MainForm
     End Function
 
     Private Sub SortSeqCircledNumbers()
-        Dim cnt As Integer
         Dim startedToShowFieldCodes As Boolean
         With wdObj.ActiveDocument
             ' This is a fixed step count, not derived from the document.
-            cnt = 20
-            ShowPrgsForm(My.Resources.TadStrings.msgSortCircledNumbersOn, cnt)
+            ShowPrgsForm(My.Resources.TadStrings.msgSortCircledNumbersOn, 20)
             prgsForm.TopMost = True
 
             prgsForm.TopMost = False
