@@ -15,13 +15,11 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub InstallMouseHook()
         If MHHookID = IntPtr.Zero Then
-            Dim mdl As Diagnostics.ProcessModule
             With Diagnostics.Process.GetCurrentProcess
-                mdl = .MainModule
                 ' Low-level hooks take the current process's module handle and thread id 0.
                 ' MDLLHookProcDelegate must stay referenced for as long as the hook is installed,
                 ' or the callback can be collected.
-                MHHookID = SetWindowsHookEx(WH_MOUSE_LL, MDLLHookProcDelegate, GetModuleHandle(mdl.ModuleName), 0)
+                MHHookID = SetWindowsHookEx(WH_MOUSE_LL, MDLLHookProcDelegate, GetModuleHandle(.MainModule.ModuleName), 0)
             End With
             If MHHookID = IntPtr.Zero Then
                 TadShowMsg(My.Resources.TadStrings.msgFailed2CreateMouseHook, My.Resources.TadStrings.msgException, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -183,8 +181,7 @@ Partial Public Class MainForm
     End Sub
 
     Friend Function GetCurTS() As ModTypeDef.TemplateSetup
-        Dim ts As ModTypeDef.TemplateSetup = ThesisTemplateSetups(CurTemplateSetupID)
-        Return ts
+        Return ThesisTemplateSetups(CurTemplateSetupID)
     End Function
 
     Friend Sub CommitToggleFieldCodes()
