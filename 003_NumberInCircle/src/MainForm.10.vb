@@ -228,13 +228,13 @@ Partial Public Class MainForm
                 ' Probes the first selected character for a note reference.
                 aWdRng0.Collapse(Word.WdCollapseDirection.wdCollapseStart)
                 aWdRng0.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                aWdRng1 = GetRang4Jump(aWdRng0)
+                aWdRng1 = GetRng4Jump(aWdRng0)
                 ' No note at the first character: the one-character window is shifted left and
                 ' tried again. For a selection starting at 100, 100–101 is tried, then 99–100.
                 If IsNothing(aWdRng1) Then
                     aWdRng0.MoveStart(Word.WdUnits.wdCharacter, -1)
                     aWdRng0.MoveEnd(Word.WdUnits.wdCharacter, -1)
-                    aWdRng1 = GetRang4Jump(aWdRng0)
+                    aWdRng1 = GetRng4Jump(aWdRng0)
                 End If
             End If
             If Not IsNothing(aWdRng1) Then
@@ -254,7 +254,7 @@ Partial Public Class MainForm
     ''' <param name="rng">插入点处的一个字符</param>
     ''' <returns>该字符处引用标记所属注释的正文，没有时返回Nothing</returns>
     ''' <remarks>带圈的引用标记包在域中，故在整个域中查找引用标记</remarks>
-    Private Function GetRang4Jump(ByVal rng As Word.Range) As Word.Range
+    Private Function GetRng4Jump(ByVal rng As Word.Range) As Word.Range
         Dim aWdRng As Word.Range = rng.Duplicate
         ' The drawn circle follows the field of its mark, so on the circle the probe takes the
         ' character before it.
@@ -335,19 +335,19 @@ Partial Public Class MainForm
         End If
         Dim lngInsPos As Integer
         Dim wdNote As Word.Endnote
-        Dim strSubfix As String = ""
+        Dim strFontName As String = ""
         Dim aTmplSetup As ModTypeDef.TemplateSetup = ThesisTemplateSetups.Item(CurTemplateSetupID)
         ' Validation runs before fields are switched to results, so a rejected number leaves the
         ' document untouched.
         If Not CheckValid4EntCircledNumInsertion(num) Then Exit Sub
         ToggleFields2Results()
-        Dim bln1st, bInner, bInnerShadow, bInnerGlow As Boolean
-        Dim sngInnerSize, sngInnerTrans As Single
-        Dim bOuter, bOuterShadow, bOuterGlow As Boolean
-        Dim sngOuterSize, sngOuterTrans, sngNumSize As Single
-        Dim fltOuterWidth As Single
-        Dim bln3D, bLine As Boolean
-        Dim clrNum, clrCircle, intBullet As Integer
+        Dim bInverse, bSuperScript, bLargeCircle, bLongCircle As Boolean
+        Dim sngMoveRight, sngMoveDown As Single
+        Dim bDoubleCircle, bFillTens, bFillHundreds As Boolean
+        Dim sngShrink2Digits, sngShrink3Digits, sngShrinkCircle As Single
+        Dim sngWidth As Single
+        Dim bBoldCircle, bBoldNormal As Boolean
+        Dim clrCircle, clrNum, intSuperScriptLoc As Integer
         With wdObj.Selection
             If IsSelInEndnoteText() Then
                 wdNote = .Endnotes.Item(1)
@@ -357,8 +357,8 @@ Partial Public Class MainForm
                 .Document.Range(lngInsPos + 2, lngInsPos + 2).Select()
             End If
 
-            FillParams4CircledNumNormal(aTmplSetup, strSubfix, fltOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, bln3D, bLine, intBullet)
-            DrawCircledNumber(num, strSubfix, fltOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, .Range, False, bln3D, bLine, intBullet)
+            FillParams4CircledNumNormal(aTmplSetup, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, bBoldCircle, bBoldNormal, intSuperScriptLoc)
+            DrawCircledNumber(num, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, .Range, False, bBoldCircle, bBoldNormal, intSuperScriptLoc)
             '插入尾注引用标记
             Dim wdFld1 As Word.Field = .Document.Fields.Add(.Range, Word.WdFieldType.wdFieldEmpty, "", False)
             wdFld1.ShowCodes = True
@@ -386,8 +386,8 @@ Partial Public Class MainForm
             wdRngFld = wdFld2.Result
             wdRngFld.Select()
             '处理尾注中的圆圈序号
-            FillParams4CircledNumFootnote(aTmplSetup, strSubfix, fltOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, bln3D, bLine, intBullet)
-            DrawCircledNumber(num, strSubfix, fltOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, .Range, False, bln3D, bLine, intBullet)
+            FillParams4CircledNumFootnote(aTmplSetup, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, bBoldCircle, bBoldNormal, intSuperScriptLoc)
+            DrawCircledNumber(num, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, .Range, False, bBoldCircle, bBoldNormal, intSuperScriptLoc)
             ' Steps past the drawn number before centring the baseline.
             .MoveRight(Word.WdUnits.wdCharacter, 2)
             .ParagraphFormat.BaseLineAlignment = Word.WdBaselineAlignment.wdBaselineAlignCenter
@@ -408,16 +408,16 @@ Partial Public Class MainForm
         End If
         Dim lngInsPos As Integer
         Dim wdNote As Word.Footnote
-        Dim strSubfix As String = ""
+        Dim strFontName As String = ""
         Dim aTmplSetup As ModTypeDef.TemplateSetup = ThesisTemplateSetups.Item(CurTemplateSetupID)
         If Not CheckValid4FntCircledNumInsertion(num) Then Exit Sub
         ToggleFields2Results()
-        Dim bln1st, bInner, bInnerShadow, bInnerGlow As Boolean
-        Dim sngInnerSize, sngInnerTrans As Single
-        Dim bOuter, bOuterShadow, bOuterGlow As Boolean
-        Dim sngOuterSize, sngOuterTrans, sngOuterWidth, sngNumSize As Single
-        Dim bln3D, bLine As Boolean
-        Dim clrNum, clrCircle, intBullet As Integer
+        Dim bInverse, bSuperScript, bLargeCircle, bLongCircle As Boolean
+        Dim sngMoveRight, sngMoveDown As Single
+        Dim bDoubleCircle, bFillTens, bFillHundreds As Boolean
+        Dim sngShrink2Digits, sngShrink3Digits, sngWidth, sngShrinkCircle As Single
+        Dim bBoldCircle, bBoldNormal As Boolean
+        Dim clrCircle, clrNum, intSuperScriptLoc As Integer
         Dim strTextXML1 As String
         With wdObj.Selection
             If IsSelInFootnoteText() Then
@@ -426,8 +426,8 @@ Partial Public Class MainForm
                 .Document.Range(lngInsPos + 2, lngInsPos + 2).Select()
             End If
 
-            FillParams4CircledNumNormal(aTmplSetup, strSubfix, sngOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, bln3D, bLine, intBullet)
-            DrawCircledNumber(num, strSubfix, sngOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, .Range, False, bln3D, bLine, intBullet)
+            FillParams4CircledNumNormal(aTmplSetup, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, bBoldCircle, bBoldNormal, intSuperScriptLoc)
+            DrawCircledNumber(num, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, .Range, False, bBoldCircle, bBoldNormal, intSuperScriptLoc)
             '插入脚注引用标记
             Dim wdFld1 As Word.Field = .Document.Fields.Add(.Range, Word.WdFieldType.wdFieldEmpty, "", False)
             wdFld1.ShowCodes = True
@@ -451,8 +451,8 @@ Partial Public Class MainForm
             wdRngFld = wdFld2.Result
             wdRngFld.Select()
             '处理脚注中的圆圈序号
-            FillParams4CircledNumFootnote(aTmplSetup, strSubfix, sngOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, bln3D, bLine, intBullet)
-            DrawCircledNumber(num, strSubfix, sngOuterWidth, bInner, sngInnerSize, sngInnerTrans, sngOuterSize, sngOuterTrans, sngNumSize, clrNum, clrCircle, bln1st, bInnerShadow, bInnerGlow, bOuter, bOuterShadow, bOuterGlow, .Range, False, bln3D, bLine, intBullet)
+            FillParams4CircledNumFootnote(aTmplSetup, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, bBoldCircle, bBoldNormal, intSuperScriptLoc)
+            DrawCircledNumber(num, strFontName, sngWidth, bSuperScript, sngMoveRight, sngMoveDown, sngShrink2Digits, sngShrink3Digits, sngShrinkCircle, clrCircle, clrNum, bInverse, bLargeCircle, bLongCircle, bDoubleCircle, bFillTens, bFillHundreds, .Range, False, bBoldCircle, bBoldNormal, intSuperScriptLoc)
             .MoveRight(Word.WdUnits.wdCharacter, 2)
             .ParagraphFormat.BaseLineAlignment = Word.WdBaselineAlignment.wdBaselineAlignCenter
 
