@@ -9,54 +9,54 @@ Partial Public Class MainForm
                                                   fillTens As Boolean, fillHundreds As Boolean, boldCircle As Boolean, boldNormal As Boolean, superScriptLoc As Integer)
 
         num = FillZeros(num, fillTens, fillHundreds)
-        Dim sw As Integer
+        Dim width4Bmp As Integer
 
-        Dim fir As Single
-        Dim sed As Single
-        Dim ai As Single
+        Dim left4Num As Single
+        Dim top4Num As Single
+        Dim len2AddWd As Single
 
-        ' Canvas width is 128 plus ai, the straight section between the two half circles: 168 for
+        ' Canvas width is 128 plus len2AddWd, the straight section between the two half circles: 168 for
         ' two digits, 218 for three. Any other length uses the three-digit layout.
         Dim len As Integer = num.Length
         If len = 1 Then
-            fir = 36
-            sed = IIf(superScriptLoc = 0, 46, 18)
-            sw = 128
+            left4Num = 36
+            top4Num = IIf(superScriptLoc = 0, 46, 18)
+            width4Bmp = 128
         ElseIf len = 2 Then
-            fir = 30
-            sed = IIf(superScriptLoc = 0, 46, 18)
-            ai = 40
-            sw = 168
+            left4Num = 30
+            top4Num = IIf(superScriptLoc = 0, 46, 18)
+            len2AddWd = 40
+            width4Bmp = 168
         Else
-            fir = 28
-            sed = IIf(superScriptLoc = 0, 46, 18)
-            ai = 90
-            sw = 218
+            left4Num = 28
+            top4Num = IIf(superScriptLoc = 0, 46, 18)
+            len2AddWd = 90
+            width4Bmp = 218
         End If
 
-        Dim sh As Single = 82
-        Dim shh As Integer = 256
+        Dim fontNumSz As Single = 82
+        Dim height4Bmp As Integer = 256
 
-        Dim wW As Integer = 123
-        Dim hH As Integer = 123
+        Dim width4Ellipse As Integer = 123
+        Dim height4Ellipse As Integer = 123
 
-        Dim xi As Integer = 2
-        ' yi and sed share the same value, so the number moves with the frame. superScriptLoc 0
+        Dim left4Ellipse As Integer = 2
+        ' top4Ellipse and top4Num share the same value, so the number moves with the frame. superScriptLoc 0
         ' puts the frame lower in the 256-tall canvas; any other value puts it higher.
-        Dim yi As Integer = IIf(superScriptLoc = 0, 46, 18)
+        Dim top4Ellipse As Integer = IIf(superScriptLoc = 0, 46, 18)
 
         ' The bold pen is twice as wide (8 against 4), so the canvas grows by 2 and the frame
         ' shrinks and shifts by 2 to keep the thicker stroke inside.
         If boldCircle Then
-            sw = sw + 2
-            shh = shh + 2
-            xi = xi + 2
-            yi = yi + 2
-            wW = wW - 2
-            hH = hH - 2
+            width4Bmp = width4Bmp + 2
+            height4Bmp = height4Bmp + 2
+            left4Ellipse = left4Ellipse + 2
+            top4Ellipse = top4Ellipse + 2
+            width4Ellipse = width4Ellipse - 2
+            height4Ellipse = height4Ellipse - 2
 
-            fir = fir + 1
-            sed = sed + 1
+            left4Num = left4Num + 1
+            top4Num = top4Num + 1
         End If
 
         Dim scale As Single
@@ -64,62 +64,62 @@ Partial Public Class MainForm
         ' is scaled and the canvas stays in unscaled pixels.
         If created4mRibbon Then
             scale = scaleDpi
-            ' sw and shh are Integer, so the scaled values are rounded to whole pixels.
-            sw = sw * scale
-            shh = shh * scale
+            ' width4Bmp and height4Bmp are Integer, so the scaled values are rounded to whole pixels.
+            width4Bmp = width4Bmp * scale
+            height4Bmp = height4Bmp * scale
         Else
             scale = scaleDpi2
-            sh = sh * scale
+            fontNumSz = fontNumSz * scale
         End If
-        wW = wW * scale
-        hH = hH * scale
-        xi = xi * scale
-        yi = yi * scale
+        width4Ellipse = width4Ellipse * scale
+        height4Ellipse = height4Ellipse * scale
+        left4Ellipse = left4Ellipse * scale
+        top4Ellipse = top4Ellipse * scale
 
         mr = mr * scale
         md = md * scale
-        fir = fir * scale
-        sed = sed * scale
-        ai = ai * scale
+        left4Num = left4Num * scale
+        top4Num = top4Num * scale
+        len2AddWd = len2AddWd * scale
         sc = sc * scale
 
         ' sc shrinks the frame by sc on each side and moves the text up and left by the same
         ' amount.
-        fir = fir - sc
-        sed = sed - sc
-        wW = wW - sc * 2
-        hH = hH - sc * 2
+        left4Num = left4Num - sc
+        top4Num = top4Num - sc
+        width4Ellipse = width4Ellipse - sc * 2
+        height4Ellipse = height4Ellipse - sc * 2
         If created4mRibbon Then
             ' Height shrinks in proportion to the width trim so the canvas keeps its ratio, and it
-            ' must read sw before sw is trimmed on the next line. Example: scale 1.5 and sc 2 give
-            ' sc 3, sw 192 and shh 384; shh drops by 3*2*384/192 = 12 to 372, then sw drops to
+            ' must read width4Bmp before width4Bmp is trimmed on the next line. Example: scale 1.5 and sc 2 give
+            ' sc 3, width4Bmp 192 and height4Bmp 384; height4Bmp drops by 3*2*384/192 = 12 to 372, then width4Bmp drops to
             ' 186.
-            shh = shh - sc * 2 * shh / sw
-            sw = sw - sc * 2
+            height4Bmp = height4Bmp - sc * 2 * height4Bmp / width4Bmp
+            width4Bmp = width4Bmp - sc * 2
         Else
-            ' Here sw and shh were never scaled, so sc is divided by scale to trim them in
-            ' unscaled units. shh is again computed from the untrimmed sw.
-            shh = shh - sc * 2 * shh / sw / scale
-            sw = sw - sc * 2 / scale
+            ' Here width4Bmp and height4Bmp were never scaled, so sc is divided by scale to trim them in
+            ' unscaled units. height4Bmp is again computed from the untrimmed width4Bmp.
+            height4Bmp = height4Bmp - sc * 2 * height4Bmp / width4Bmp / scale
+            width4Bmp = width4Bmp - sc * 2 / scale
         End If
 
         ' This bitmap only supplies the reference device context for the metafile; nothing is
         ' drawn on it.
-        Dim bitmap As New Bitmap(sw, shh)
-        Dim gg As Graphics = Graphics.FromImage(bitmap)
+        Dim bitmap As New Bitmap(width4Bmp, height4Bmp)
+        Dim gBmp As Graphics = Graphics.FromImage(bitmap)
 
         Dim tempFile As String = IO.Path.GetTempFileName()
-        Dim mf1 As New Imaging.Metafile(tempFile, gg.GetHdc, New Rectangle(0, 0, sw, shh), Imaging.MetafileFrameUnit.Pixel)
+        Dim metafile As New Imaging.Metafile(tempFile, gBmp.GetHdc, New Rectangle(0, 0, width4Bmp, height4Bmp), Imaging.MetafileFrameUnit.Pixel)
         Dim c1 As Color = Color.FromArgb(co)
         Dim c2 As Color = Color.FromArgb(co2)
         ' With equal colours the number would vanish into the fill, so it is drawn in white.
         If co = co2 Then c2 = Color.White
-        Dim SB As New SolidBrush(c1)
+        Dim brush As New SolidBrush(c1)
         Dim mFont As Font
         If boldNormal Then
-            mFont = New Font(fontName, sh, FontStyle.Bold)
+            mFont = New Font(fontName, fontNumSz, FontStyle.Bold)
         Else
-            mFont = New Font(fontName, sh, FontStyle.Regular)
+            mFont = New Font(fontName, fontNumSz, FontStyle.Regular)
         End If
         Dim myPen As Pen
         If boldCircle Then
@@ -127,41 +127,41 @@ Partial Public Class MainForm
         Else
             myPen = New Pen(c1, 4 * scale)
         End If
-        Dim g As Graphics = Graphics.FromImage(mf1)
+        Dim g As Graphics = Graphics.FromImage(metafile)
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
 
         If len = 1 Then
-            g.FillEllipse(SB, New Rectangle(xi, yi, wW, hH))
-            g.DrawEllipse(myPen, New Rectangle(xi, yi, wW, hH))
-            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(fir + mr, sed + md), StringFormat.GenericTypographic)
+            g.FillEllipse(brush, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse))
+            g.DrawEllipse(myPen, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse))
+            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(left4Num + mr, top4Num + md), StringFormat.GenericTypographic)
         Else
             ' Two or more digits give a rounded frame made of a left half ellipse, a middle
-            ' rectangle and a right half ellipse shifted by ai.
-            g.FillPie(SB, New Rectangle(xi, yi, wW, hH), 90, 180)
+            ' rectangle and a right half ellipse shifted by len2AddWd.
+            g.FillPie(brush, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse), 90, 180)
             ' The rectangle reaches one scale unit past each half ellipse's centre so that no seam
             ' shows between the pieces.
-            g.FillRectangle(SB, CSng(xi + wW / 2 - scale), yi, ai + 2 * scale, hH)
-            g.FillPie(SB, New Rectangle(xi + ai, yi, wW, hH), 270, 180)
+            g.FillRectangle(brush, CSng(left4Ellipse + width4Ellipse / 2 - scale), top4Ellipse, len2AddWd + 2 * scale, height4Ellipse)
+            g.FillPie(brush, New Rectangle(left4Ellipse + len2AddWd, top4Ellipse, width4Ellipse, height4Ellipse), 270, 180)
 
-            g.DrawArc(myPen, New Rectangle(xi, yi, wW, hH), 90, 180)
+            g.DrawArc(myPen, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse), 90, 180)
             ' The outline is the two arcs joined by top and bottom lines, extended by scale at
             ' each end like the fill.
-            g.DrawLine(myPen, CSng(xi + wW / 2 - scale), yi, CSng(xi + wW / 2 + ai + scale), yi)
-            g.DrawArc(myPen, New Rectangle(xi + ai, yi, wW, hH), 270, 180)
-            g.DrawLine(myPen, CSng(xi + wW / 2 + ai + scale), yi + hH, CSng(xi + wW / 2 - scale), yi + hH)
+            g.DrawLine(myPen, CSng(left4Ellipse + width4Ellipse / 2 - scale), top4Ellipse, CSng(left4Ellipse + width4Ellipse / 2 + len2AddWd + scale), top4Ellipse)
+            g.DrawArc(myPen, New Rectangle(left4Ellipse + len2AddWd, top4Ellipse, width4Ellipse, height4Ellipse), 270, 180)
+            g.DrawLine(myPen, CSng(left4Ellipse + width4Ellipse / 2 + len2AddWd + scale), top4Ellipse + height4Ellipse, CSng(left4Ellipse + width4Ellipse / 2 - scale), top4Ellipse + height4Ellipse)
 
-            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(fir + mr, sed + md), StringFormat.GenericTypographic)
+            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(left4Num + mr, top4Num + md), StringFormat.GenericTypographic)
         End If
 
         g.Save()
         g.Dispose()
-        gg.ReleaseHdc()
-        gg.Dispose()
+        gBmp.ReleaseHdc()
+        gBmp.Dispose()
         ' Disposing the metafile finishes writing tempFile, which must happen before AddPicture
         ' reads it.
-        mf1.Dispose()
-        bitmap.Dispose() : SB.Dispose() : mFont.Dispose() : myPen.Dispose()
+        metafile.Dispose()
+        bitmap.Dispose() : brush.Dispose() : mFont.Dispose() : myPen.Dispose()
 
         ' When set, the range is cleared so the picture replaces it instead of being inserted
         ' beside it.
@@ -173,15 +173,15 @@ Partial Public Class MainForm
         Dim ip As Word.InlineShape = ips.AddPicture(tempFile, False, True, rng)
         ' The canvas is 256 tall against a 128-wide circle, so the given width is doubled to set
         ' the picture height. The picture width then follows the canvas ratio.
-        Dim width1 As Single = wdObj.CentimetersToPoints(width * 2)
+        Dim picHeight As Single = wdObj.CentimetersToPoints(width * 2)
 
         ips = Nothing
         IO.File.Delete(tempFile)
         ' If sizing fails, the picture stays in the document at its inserted size.
         Try
             ip.LockAspectRatio = Microsoft.Office.Core.MsoTriState.msoTrue
-            ip.Height = width1
-            ip.Width = width1 * sw / shh
+            ip.Height = picHeight
+            ip.Width = picHeight * width4Bmp / height4Bmp
         Catch ex As Exception
         End Try
     End Sub
@@ -190,163 +190,163 @@ Partial Public Class MainForm
                                                fillTens As Boolean, fillHundreds As Boolean, doubleCircle As Boolean, boldCircle As Boolean, boldNormal As Boolean, superScriptLoc As Integer)
 
         num = FillZeros(num, fillTens, fillHundreds)
-        Dim sw As Integer
-        Dim fir As Single
-        Dim sed As Single
-        Dim ai As Single
+        Dim width4Bmp As Integer
+        Dim left4Num As Single
+        Dim top4Num As Single
+        Dim len2AddWd As Single
 
         Dim len As Integer = num.Length
         If len = 1 Then
-            fir = 36
-            sed = IIf(superScriptLoc = 0, 46, 18)
-            sw = 128
+            left4Num = 36
+            top4Num = IIf(superScriptLoc = 0, 46, 18)
+            width4Bmp = 128
         ElseIf len = 2 Then
-            fir = 30
-            sed = IIf(superScriptLoc = 0, 46, 18)
-            ai = 40
-            sw = 168
+            left4Num = 30
+            top4Num = IIf(superScriptLoc = 0, 46, 18)
+            len2AddWd = 40
+            width4Bmp = 168
         Else
-            fir = 28
-            sed = IIf(superScriptLoc = 0, 46, 18)
-            ai = 90
-            sw = 218
+            left4Num = 28
+            top4Num = IIf(superScriptLoc = 0, 46, 18)
+            len2AddWd = 90
+            width4Bmp = 218
         End If
 
-        Dim sh As Single = 82
-        Dim shh As Integer = 256
+        Dim fontNumSz As Single = 82
+        Dim height4Bmp As Integer = 256
 
-        Dim wW As Integer = 123
-        Dim hH As Integer = 123
+        Dim width4Ellipse As Integer = 123
+        Dim height4Ellipse As Integer = 123
 
-        Dim xi As Integer = 2
-        Dim yi As Integer = IIf(superScriptLoc = 0, 46, 18)
+        Dim left4Ellipse As Integer = 2
+        Dim top4Ellipse As Integer = IIf(superScriptLoc = 0, 46, 18)
 
         If boldCircle Then
-            sw = sw + 2
-            shh = shh + 2
-            xi = xi + 2
-            yi = yi + 2
-            wW = wW - 2
-            hH = hH - 2
+            width4Bmp = width4Bmp + 2
+            height4Bmp = height4Bmp + 2
+            left4Ellipse = left4Ellipse + 2
+            top4Ellipse = top4Ellipse + 2
+            width4Ellipse = width4Ellipse - 2
+            height4Ellipse = height4Ellipse - 2
 
-            fir = fir + 1
-            sed = sed + 1
+            left4Num = left4Num + 1
+            top4Num = top4Num + 1
         End If
 
         Dim scale As Single
         If created4mRibbon Then
             scale = scaleDpi
-            sw = sw * scale
-            shh = shh * scale
+            width4Bmp = width4Bmp * scale
+            height4Bmp = height4Bmp * scale
         Else
             scale = scaleDpi2
-            sh = sh * scale
+            fontNumSz = fontNumSz * scale
         End If
-        wW = wW * scale
-        hH = hH * scale
-        xi = xi * scale
-        yi = yi * scale
+        width4Ellipse = width4Ellipse * scale
+        height4Ellipse = height4Ellipse * scale
+        left4Ellipse = left4Ellipse * scale
+        top4Ellipse = top4Ellipse * scale
 
         mr = mr * scale
         md = md * scale
-        fir = fir * scale
-        sed = sed * scale
-        ai = ai * scale
+        left4Num = left4Num * scale
+        top4Num = top4Num * scale
+        len2AddWd = len2AddWd * scale
         sc = sc * scale
 
-        fir = fir - sc
-        sed = sed - sc
-        wW = wW - sc * 2
-        hH = hH - sc * 2
+        left4Num = left4Num - sc
+        top4Num = top4Num - sc
+        width4Ellipse = width4Ellipse - sc * 2
+        height4Ellipse = height4Ellipse - sc * 2
         If created4mRibbon Then
-            shh = shh - sc * 2 * shh / sw
-            sw = sw - sc * 2
+            height4Bmp = height4Bmp - sc * 2 * height4Bmp / width4Bmp
+            width4Bmp = width4Bmp - sc * 2
         Else
-            shh = shh - sc * 2 * shh / sw / scale
-            sw = sw - sc * 2 / scale
+            height4Bmp = height4Bmp - sc * 2 * height4Bmp / width4Bmp / scale
+            width4Bmp = width4Bmp - sc * 2 / scale
         End If
 
-        Dim bitmap As New Bitmap(sw, shh)
-        Dim gg As Graphics = Graphics.FromImage(bitmap)
+        Dim bitmap As New Bitmap(width4Bmp, height4Bmp)
+        Dim gBmp As Graphics = Graphics.FromImage(bitmap)
 
         Dim tempFile As String = IO.Path.GetTempFileName()
-        Dim mf1 As New Imaging.Metafile(tempFile, gg.GetHdc, New Rectangle(0, 0, sw, shh), Imaging.MetafileFrameUnit.Pixel)
+        Dim metafile As New Imaging.Metafile(tempFile, gBmp.GetHdc, New Rectangle(0, 0, width4Bmp, height4Bmp), Imaging.MetafileFrameUnit.Pixel)
         Dim c1 As Color = Color.FromArgb(co)
         ' There is no fill here, so equal colours are not swapped to white.
         Dim c2 As Color = Color.FromArgb(co2)
 
-        Dim myPen2 As Pen = Nothing
+        Dim myPen As Pen = Nothing
         Dim mFont As Font
         If boldNormal Then
-            mFont = New Font(fontName, sh, FontStyle.Bold)
+            mFont = New Font(fontName, fontNumSz, FontStyle.Bold)
         Else
-            mFont = New Font(fontName, sh, FontStyle.Regular)
+            mFont = New Font(fontName, fontNumSz, FontStyle.Regular)
         End If
-        Dim w As Integer
-        ' myPen2 starts as Nothing and is drawn with below, so this call must supply it. w is the
+        Dim distanceOfLayers As Integer
+        ' myPen starts as Nothing and is drawn with below, so this call must supply it. distanceOfLayers is the
         ' inset of the inner ring.
-        FillParams4DoubleCircle(doubleCircle, boldCircle, c1, scale, myPen2, w)
+        FillParams4DoubleCircle(doubleCircle, boldCircle, c1, scale, myPen, distanceOfLayers)
 
-        Dim g As Graphics = Graphics.FromImage(mf1)
+        Dim g As Graphics = Graphics.FromImage(metafile)
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
 
         If len = 1 Then
-            g.DrawEllipse(myPen2, New Rectangle(xi, yi, wW, hH))
+            g.DrawEllipse(myPen, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse))
 
-            ' The inner ring is inset by w on every side within the outer one.
+            ' The inner ring is inset by distanceOfLayers on every side within the outer one.
             If doubleCircle Then
-                xi = xi + w
-                yi = yi + w
-                wW = wW - 2 * w
-                hH = hH - 2 * w
+                left4Ellipse = left4Ellipse + distanceOfLayers
+                top4Ellipse = top4Ellipse + distanceOfLayers
+                width4Ellipse = width4Ellipse - 2 * distanceOfLayers
+                height4Ellipse = height4Ellipse - 2 * distanceOfLayers
 
-                g.DrawEllipse(myPen2, New Rectangle(xi, yi, wW, hH))
+                g.DrawEllipse(myPen, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse))
             End If
 
-            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(fir + mr, sed + md), StringFormat.GenericTypographic)
+            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(left4Num + mr, top4Num + md), StringFormat.GenericTypographic)
         Else
-            g.DrawArc(myPen2, New Rectangle(xi, yi, wW, hH), 90, 180)
-            g.DrawLine(myPen2, CSng(xi + wW / 2 - scale), yi, CSng(xi + wW / 2 + ai + scale), yi)
-            g.DrawArc(myPen2, New Rectangle(xi + ai, yi, wW, hH), 270, 180)
-            g.DrawLine(myPen2, CSng(xi + wW / 2 + ai + scale), yi + hH, CSng(xi + wW / 2 - scale), yi + hH)
+            g.DrawArc(myPen, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse), 90, 180)
+            g.DrawLine(myPen, CSng(left4Ellipse + width4Ellipse / 2 - scale), top4Ellipse, CSng(left4Ellipse + width4Ellipse / 2 + len2AddWd + scale), top4Ellipse)
+            g.DrawArc(myPen, New Rectangle(left4Ellipse + len2AddWd, top4Ellipse, width4Ellipse, height4Ellipse), 270, 180)
+            g.DrawLine(myPen, CSng(left4Ellipse + width4Ellipse / 2 + len2AddWd + scale), top4Ellipse + height4Ellipse, CSng(left4Ellipse + width4Ellipse / 2 - scale), top4Ellipse + height4Ellipse)
 
-            ' ai is unchanged, so the inner frame keeps the same straight length and only its ends
+            ' len2AddWd is unchanged, so the inner frame keeps the same straight length and only its ends
             ' shrink.
             If doubleCircle Then
-                xi = xi + w
-                yi = yi + w
-                wW = wW - 2 * w
-                hH = hH - 2 * w
+                left4Ellipse = left4Ellipse + distanceOfLayers
+                top4Ellipse = top4Ellipse + distanceOfLayers
+                width4Ellipse = width4Ellipse - 2 * distanceOfLayers
+                height4Ellipse = height4Ellipse - 2 * distanceOfLayers
 
-                g.DrawArc(myPen2, New Rectangle(xi, yi, wW, hH), 90, 180)
-                g.DrawLine(myPen2, CSng(xi + wW / 2 - scale), yi, CSng(xi + wW / 2 + ai + scale), yi)
-                g.DrawArc(myPen2, New Rectangle(xi + ai, yi, wW, hH), 270, 180)
-                g.DrawLine(myPen2, CSng(xi + wW / 2 + ai + scale), yi + hH, CSng(xi + wW / 2 - scale), yi + hH)
+                g.DrawArc(myPen, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse), 90, 180)
+                g.DrawLine(myPen, CSng(left4Ellipse + width4Ellipse / 2 - scale), top4Ellipse, CSng(left4Ellipse + width4Ellipse / 2 + len2AddWd + scale), top4Ellipse)
+                g.DrawArc(myPen, New Rectangle(left4Ellipse + len2AddWd, top4Ellipse, width4Ellipse, height4Ellipse), 270, 180)
+                g.DrawLine(myPen, CSng(left4Ellipse + width4Ellipse / 2 + len2AddWd + scale), top4Ellipse + height4Ellipse, CSng(left4Ellipse + width4Ellipse / 2 - scale), top4Ellipse + height4Ellipse)
             End If
 
-            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(fir + mr, sed + md), StringFormat.GenericTypographic)
+            If noNum = False Then g.DrawString(num, mFont, New SolidBrush(c2), New PointF(left4Num + mr, top4Num + md), StringFormat.GenericTypographic)
         End If
 
         g.Save()
         g.Dispose()
-        gg.ReleaseHdc()
-        gg.Dispose()
-        mf1.Dispose()
-        bitmap.Dispose() : mFont.Dispose() : myPen2.Dispose()
+        gBmp.ReleaseHdc()
+        gBmp.Dispose()
+        metafile.Dispose()
+        bitmap.Dispose() : mFont.Dispose() : myPen.Dispose()
 
         If delRng4CircledNum Then rng.Delete()
 
         Dim ips As Word.InlineShapes = rng.InlineShapes
         Dim ip As Word.InlineShape = ips.AddPicture(tempFile, False, True, rng)
-        Dim width1 As Single = wdObj.CentimetersToPoints(width * 2)
+        Dim picHeight As Single = wdObj.CentimetersToPoints(width * 2)
 
         ips = Nothing
         IO.File.Delete(tempFile)
         Try
             ip.LockAspectRatio = Microsoft.Office.Core.MsoTriState.msoTrue
-            ip.Height = width1
-            ip.Width = width1 * sw / shh
+            ip.Height = picHeight
+            ip.Width = picHeight * width4Bmp / height4Bmp
         Catch ex As Exception
         End Try
     End Sub
@@ -356,132 +356,132 @@ Partial Public Class MainForm
 
         num = FillZeros(num, fillTens, fillHundreds)
         Dim fs As Single
-        Dim fir As Single
-        Dim sed As Single
+        Dim left4Num As Single
+        Dim top4Num As Single
 
         Dim len As Integer = num.Length
         If len = 1 Then
             fs = 82
-            fir = 36
-            sed = 2
+            left4Num = 36
+            top4Num = 2
         ElseIf len = 2 Then
             fs = 68
-            fir = 19
-            sed = 14
+            left4Num = 19
+            top4Num = 14
         Else
             fs = 52
-            fir = 13
-            sed = 26
+            left4Num = 13
+            top4Num = 26
         End If
 
-        Dim sw As Integer = 128
-        Dim shh As Integer = 128
+        Dim width4Bmp As Integer = 128
+        Dim height4Bmp As Integer = 128
 
-        Dim wW As Integer = 123
-        Dim hH As Integer = 123
+        Dim width4Ellipse As Integer = 123
+        Dim height4Ellipse As Integer = 123
 
 
-        Dim xi As Integer = 2
-        Dim yi As Integer = 2
+        Dim left4Ellipse As Integer = 2
+        Dim top4Ellipse As Integer = 2
 
         If boldCircle Then
-            sw = sw + 2
-            shh = shh + 2
-            xi = xi + 2
-            yi = yi + 2
-            wW = wW - 2
-            hH = hH - 2
+            width4Bmp = width4Bmp + 2
+            height4Bmp = height4Bmp + 2
+            left4Ellipse = left4Ellipse + 2
+            top4Ellipse = top4Ellipse + 2
+            width4Ellipse = width4Ellipse - 2
+            height4Ellipse = height4Ellipse - 2
 
-            fir = fir + 1
-            sed = sed + 1
+            left4Num = left4Num + 1
+            top4Num = top4Num + 1
         End If
 
         Dim scale As Single
         If created4mRibbon Then
             scale = scaleDpi
-            sw = sw * scale
-            shh = shh * scale
+            width4Bmp = width4Bmp * scale
+            height4Bmp = height4Bmp * scale
         Else
             scale = scaleDpi2
             fs = fs * scale
         End If
-        wW = wW * scale
-        hH = hH * scale
-        xi = xi * scale
-        yi = yi * scale
+        width4Ellipse = width4Ellipse * scale
+        height4Ellipse = height4Ellipse * scale
+        left4Ellipse = left4Ellipse * scale
+        top4Ellipse = top4Ellipse * scale
 
         mr = mr * scale
         md = md * scale
-        fir = fir * scale
-        sed = sed * scale
+        left4Num = left4Num * scale
+        top4Num = top4Num * scale
         sc = sc * scale
 
-        fir = fir - sc
-        sed = sed - sc
-        wW = wW - sc * 2
-        hH = hH - sc * 2
+        left4Num = left4Num - sc
+        top4Num = top4Num - sc
+        width4Ellipse = width4Ellipse - sc * 2
+        height4Ellipse = height4Ellipse - sc * 2
         If created4mRibbon Then
-            shh = shh - sc * 2 * shh / sw
-            sw = sw - sc * 2
+            height4Bmp = height4Bmp - sc * 2 * height4Bmp / width4Bmp
+            width4Bmp = width4Bmp - sc * 2
         Else
-            shh = shh - sc * 2 * shh / sw / scale
-            sw = sw - sc * 2 / scale
+            height4Bmp = height4Bmp - sc * 2 * height4Bmp / width4Bmp / scale
+            width4Bmp = width4Bmp - sc * 2 / scale
         End If
 
-        Dim bitmap As New Bitmap(sw, shh)
-        Dim gg As Graphics = Graphics.FromImage(bitmap)
+        Dim bitmap As New Bitmap(width4Bmp, height4Bmp)
+        Dim gBmp As Graphics = Graphics.FromImage(bitmap)
 
         Dim tempFile As String = IO.Path.GetTempFileName()
-        Dim mf1 As New Imaging.Metafile(tempFile, gg.GetHdc, New Rectangle(0, 0, sw, shh), Imaging.MetafileFrameUnit.Pixel)
+        Dim metafile As New Imaging.Metafile(tempFile, gBmp.GetHdc, New Rectangle(0, 0, width4Bmp, height4Bmp), Imaging.MetafileFrameUnit.Pixel)
         Dim c1 As Color = Color.FromArgb(co)
         Dim c2 As Color = Color.FromArgb(co2)
         If co = co2 Then c2 = Color.White
-        Dim SB As New SolidBrush(c1)
+        Dim brush As New SolidBrush(c1)
         Dim myPen As Pen
         If boldCircle Then
             myPen = New Pen(c1, 8 * scale)
         Else
             myPen = New Pen(c1, 4 * scale)
         End If
-        Dim g As Graphics = Graphics.FromImage(mf1)
+        Dim g As Graphics = Graphics.FromImage(metafile)
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
 
-        g.FillEllipse(SB, New Rectangle(xi, yi, wW, hH))
-        g.DrawEllipse(myPen, New Rectangle(xi, yi, wW, hH))
+        g.FillEllipse(brush, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse))
+        g.DrawEllipse(myPen, New Rectangle(left4Ellipse, top4Ellipse, width4Ellipse, height4Ellipse))
 
-        If noNum = False Then DrawDigits(g, len, num, s2d, s3d, mr, md, fs, fir, sed, scale, sc, boldCircle, boldNormal, fontName, c2)
+        If noNum = False Then DrawDigits(g, len, num, s2d, s3d, mr, md, fs, left4Num, top4Num, scale, sc, boldCircle, boldNormal, fontName, c2)
 
         g.Save()
         g.Dispose()
-        gg.ReleaseHdc()
-        gg.Dispose()
-        mf1.Dispose()
-        bitmap.Dispose() : SB.Dispose() : myPen.Dispose()
+        gBmp.ReleaseHdc()
+        gBmp.Dispose()
+        metafile.Dispose()
+        bitmap.Dispose() : brush.Dispose() : myPen.Dispose()
 
 
         If delRng4CircledNum Then rng.Delete()
 
         Dim ips As Word.InlineShapes = rng.InlineShapes
         Dim ip As Word.InlineShape = ips.AddPicture(tempFile, False, True, rng)
-        ' This canvas is square, so the given width is used as is and the height follows shh:sw.
-        Dim width1 As Single = wdObj.CentimetersToPoints(width)
+        ' This canvas is square, so the given width is used as is and the height follows height4Bmp:width4Bmp.
+        Dim picWidth As Single = wdObj.CentimetersToPoints(width)
 
         ips = Nothing
         IO.File.Delete(tempFile)
         Try
             ip.LockAspectRatio = Microsoft.Office.Core.MsoTriState.msoTrue
-            ip.Width = width1
-            ip.Height = width1 * shh / sw
+            ip.Width = picWidth
+            ip.Height = picWidth * height4Bmp / width4Bmp
         Catch ex As Exception
         End Try
     End Sub
 
-    Private Sub DrawDigitsSS(g As Graphics, len As Integer, num As String, aa As Single, s2d As Single, s3d As Single, mr As Single, md As Single, fs As Single, fx As Single, fy As Single, sd As Single, sc As Single, boldCircle As Boolean, boldNormal As Boolean, superScriptLoc As Integer, fontName As String, c2 As Color)
+    Private Sub DrawDigitsSS(g As Graphics, len As Integer, num As String, offs As Single, s2d As Single, s3d As Single, mr As Single, md As Single, fs As Single, fx As Single, fy As Single, sd As Single, sc As Single, boldCircle As Boolean, boldNormal As Boolean, superScriptLoc As Integer, fontName As String, c2 As Color)
         Dim mFont As Font
         If len = 2 Then
             If s2d = 1 Then
-                UpdateParams2DigitsSS(fs, fx, fy, sd, sc, boldCircle, superScriptLoc, aa)
+                UpdateParams2DigitsSS(fs, fx, fy, sd, sc, boldCircle, superScriptLoc, offs)
                 mFont = GetFont(boldNormal, fontName, fs)
 
                 ' The transform stays on g after this method returns, so anything drawn on g
@@ -494,13 +494,13 @@ Partial Public Class MainForm
             End If
         ElseIf len = 3 Then
             If s3d = 1 Then
-                UpdateParams3Digits1SS(fs, fx, fy, sd, sc, boldCircle, superScriptLoc, aa)
+                UpdateParams3Digits1SS(fs, fx, fy, sd, sc, boldCircle, superScriptLoc, offs)
                 mFont = GetFont(boldNormal, fontName, fs)
 
                 g.ScaleTransform(0.6, 1)
                 g.DrawString(num, mFont, New SolidBrush(c2), New PointF(fx + mr, fy + md), StringFormat.GenericTypographic)
             ElseIf s3d = 2 Then
-                UpdateParams3Digits2SS(fs, fx, fy, sd, sc, boldCircle, superScriptLoc, aa)
+                UpdateParams3Digits2SS(fs, fx, fy, sd, sc, boldCircle, superScriptLoc, offs)
                 mFont = GetFont(boldNormal, fontName, fs)
 
                 g.ScaleTransform(0.5, 1)
@@ -518,7 +518,7 @@ Partial Public Class MainForm
         mFont.Dispose()
     End Sub
 
-    Private Sub UpdateParams3Digits2SS(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean, superScriptLoc As Integer, aa As Single)
+    Private Sub UpdateParams3Digits2SS(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean, superScriptLoc As Integer, offs As Single)
         fs = 80
         fx = 49
         fy = IIf(superScriptLoc = 0, 49, 21)
@@ -535,12 +535,12 @@ Partial Public Class MainForm
         ' Factor 0.5 matches the 0.5 squeeze applied in DrawDigitsSS.
         fx = fx - sc / 0.5
         fy = fy - sc
-        ' aa is an extra upward shift applied after scaling.
-        fy = fy - aa
+        ' offs is an extra upward shift applied after scaling.
+        fy = fy - offs
 
     End Sub
 
-    Private Sub UpdateParams3Digits1SS(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean, superScriptLoc As Integer, aa As Single)
+    Private Sub UpdateParams3Digits1SS(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean, superScriptLoc As Integer, offs As Single)
         fs = 68
         fx = 39
         fy = IIf(superScriptLoc = 0, 57, 29)
@@ -556,10 +556,10 @@ Partial Public Class MainForm
         ' DrawDigitsSS.
         fx = fx - sc / 0.6
         fy = fy - sc
-        fy = fy - aa
+        fy = fy - offs
     End Sub
 
-    Private Sub UpdateParams2DigitsSS(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean, superScriptLoc As Integer, aa As Single)
+    Private Sub UpdateParams2DigitsSS(ByRef fs As Single, ByRef fx As Single, ByRef fy As Single, sd As Single, sc As Single, boldCircle As Boolean, superScriptLoc As Integer, offs As Single)
         fs = 80
         fx = 26
         fy = IIf(superScriptLoc = 0, 48, 20)
@@ -576,7 +576,7 @@ Partial Public Class MainForm
         ' shift of exactly sc.
         fx = fx - sc / 0.8
         fy = fy - sc
-        fy = fy - aa
+        fy = fy - offs
     End Sub
 
 End Class
