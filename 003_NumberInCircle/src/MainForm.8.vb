@@ -117,17 +117,17 @@ Partial Public Class MainForm
         Return num
     End Function
 
-    Private Sub FillParams4DoubleCircle(doubleCircle As Boolean, boldCircle As Boolean, c As Color, sd As Single, ByRef p As Pen, ByRef oo As Integer)
-        ' oo is set only for double circles, so otherwise the caller's value stays. A double
+    Private Sub FillParams4DoubleCircle(doubleCircle As Boolean, boldCircle As Boolean, c As Color, sd As Single, ByRef p As Pen, ByRef distanceOfLayers As Integer)
+        ' distanceOfLayers is set only for double circles, so otherwise the caller's value stays. A double
         ' circle uses thinner pens than a single bold circle, so both rings fit.
         If doubleCircle Then
             If boldCircle Then
                 p = New Pen(c, 6 * sd)
-                ' oo is an Integer, so the inset rounds. For example, 10 * 1.25 = 12.5 gives 12.
-                oo = 10 * sd
+                ' distanceOfLayers is an Integer, so the inset rounds. For example, 10 * 1.25 = 12.5 gives 12.
+                distanceOfLayers = 10 * sd
             Else
                 p = New Pen(c, 4 * sd)
-                oo = 8 * sd
+                distanceOfLayers = 8 * sd
             End If
         Else
             If boldCircle Then
@@ -150,12 +150,12 @@ Partial Public Class MainForm
         Dim g, gBmp As Graphics
         Dim picPath As String
         Dim shape As Word.InlineShape
-        Dim sd, w As Single
-        Dim x, y, cw, ch, x2, y2 As Integer
+        Dim sd, picWidth As Single
+        Dim x, y, cw, ch, width4Bmp, height4Bmp As Integer
         Dim c, c2 As Color
         Dim m As Imaging.Metafile
         Dim p As Pen
-        Dim oo As Integer
+        Dim distanceOfLayers As Integer
         Dim len As Integer = num.Length
         If len = 1 Then
             fSizeS(0) = 82 : fXi(0) = 36 : fYi(0) = 2
@@ -164,12 +164,12 @@ Partial Public Class MainForm
         Else
             fSizeS(0) = 52 : fXi(0) = 13 : fYi(0) = 26
         End If
-        x2 = 128 : y2 = 128 : cw = 123 : ch = 123 : x = 2 : y = 2
+        width4Bmp = 128 : height4Bmp = 128 : cw = 123 : ch = 123 : x = 2 : y = 2
         If boldCircle Then
             ' The canvas grows by 2 and the circle moves in by 2, so half of the bold pen still
             ' fits. At sd = 1 the circle sits at x = 4 and the pen is 8 wide, so its outer edge
             ' touches 0.
-            x2 += 2 : y2 += 2 : x += 2 : y += 2
+            width4Bmp += 2 : height4Bmp += 2 : x += 2 : y += 2
             cw -= 2 : ch -= 2
             fXi(0) += 1 : fYi(0) += 1
         End If
@@ -177,7 +177,7 @@ Partial Public Class MainForm
         ' canvas keeps its base size and only the font is scaled. The UpdateParams helpers follow
         ' the same rule.
         If created4mRibbon Then
-            sd = scaleDpi : x2 *= sd : y2 *= sd
+            sd = scaleDpi : width4Bmp *= sd : height4Bmp *= sd
         Else
             sd = scaleDpi2 : fSizeS(0) *= sd
         End If
@@ -190,31 +190,31 @@ Partial Public Class MainForm
 
         cw -= sc * 2 : ch -= sc * 2
         If created4mRibbon Then
-            ' y2 is reduced before x2 because its ratio uses the old x2. For example, with x2 = y2
+            ' height4Bmp is reduced before width4Bmp because its ratio uses the old width4Bmp. For example, with width4Bmp = height4Bmp
             ' = 160 and a scaled sc of 2.5, both become 155.
-            y2 -= sc * 2 * y2 / x2 : x2 -= sc * 2
+            height4Bmp -= sc * 2 * height4Bmp / width4Bmp : width4Bmp -= sc * 2
         Else
             ' Here the canvas was never scaled, so sc, which is already multiplied by sd, is
             ' divided by sd again to get back to canvas pixels.
-            y2 -= sc * 2 * y2 / x2 / sd : x2 -= sc * 2 / sd
+            height4Bmp -= sc * 2 * height4Bmp / width4Bmp / sd : width4Bmp -= sc * 2 / sd
         End If
 
-        bmp = New Bitmap(x2, y2)
+        bmp = New Bitmap(width4Bmp, height4Bmp)
         gBmp = Graphics.FromImage(bmp)
         picPath = System.IO.Path.GetTempFileName
         ' The bitmap only supplies a reference device context. The picture that gets inserted is
         ' the vector metafile written to picPath.
-        m = New Imaging.Metafile(picPath, gBmp.GetHdc, New Rectangle(0, 0, x2, y2), MetafileFrameUnit.Pixel)
+        m = New Imaging.Metafile(picPath, gBmp.GetHdc, New Rectangle(0, 0, width4Bmp, height4Bmp), MetafileFrameUnit.Pixel)
         c = Color.FromArgb(co) : c2 = Color.FromArgb(co2)
         p = Nothing
-        Call FillParams4DoubleCircle(doubleCircle, boldCircle, c, sd, p, oo)
+        Call FillParams4DoubleCircle(doubleCircle, boldCircle, c, sd, p, distanceOfLayers)
         g = Graphics.FromImage(m)
         g.SmoothingMode = SmoothingMode.AntiAlias
         g.TextRenderingHint = TextRenderingHint.AntiAlias
         g.DrawEllipse(p, New Rectangle(x, y, cw, ch))
         If doubleCircle Then
-            ' The inner ring is inset by oo on every side.
-            x += oo : y += oo : cw -= 2 * oo : ch -= 2 * oo
+            ' The inner ring is inset by distanceOfLayers on every side.
+            x += distanceOfLayers : y += distanceOfLayers : cw -= 2 * distanceOfLayers : ch -= 2 * distanceOfLayers
             g.DrawEllipse(p, New Rectangle(x, y, cw, ch))
         End If
         If Not noNum Then
@@ -235,7 +235,7 @@ Partial Public Class MainForm
         ' The picture is embedded rather than linked, so the temporary file can be deleted right
         ' after insertion.
         shape = rng.InlineShapes.AddPicture(picPath, False, True, rng)
-        w = wdObj.CentimetersToPoints(width)
+        picWidth = wdObj.CentimetersToPoints(width)
         
         File.Delete(picPath)
 
@@ -243,10 +243,10 @@ Partial Public Class MainForm
         ' size Word gave it.
         Try
             shape.LockAspectRatio = MsoTriState.msoTrue
-            shape.Width = w
+            shape.Width = picWidth
             ' Height follows the canvas aspect, so superscript and enlarged canvases keep their
             ' proportions.
-            shape.Height = w * y2 / x2
+            shape.Height = picWidth * height4Bmp / width4Bmp
         Catch ex As Exception
 
         End Try
@@ -265,40 +265,40 @@ Partial Public Class MainForm
         Dim g, gBmp As Graphics
         Dim picPath As String
         Dim shape As Word.InlineShape
-        Dim sd, w As Single
-        Dim x, y, cw, ch, x2, y2 As Integer
+        Dim sd, picWidth As Single
+        Dim x, y, cw, ch, width4Bmp, height4Bmp As Integer
         Dim c, c2 As Color
         Dim m As Imaging.Metafile
-        Dim oo As Integer
+        Dim offs As Integer
         Dim len As Integer = num.Length
-        Dim drlen As Single
+        Dim enlargeRatio As Single
         Dim br As SolidBrush, p As Pen
         If len = 1 Then
             fSizeS(0) = 82 : fXi(0) = 36
             fYi(0) = IIf(superScriptLoc = 0, 46, 18)
-            drlen = 1
+            enlargeRatio = 1
         ElseIf len = 2 Then
             fSizeS(0) = 68 : fXi(0) = 19
             fYi(0) = IIf(superScriptLoc = 0, 58, 30)
-            drlen = 1
+            enlargeRatio = 1
         Else
             fSizeS(0) = 52 : fXi(0) = 13
             fYi(0) = IIf(superScriptLoc = 0, 70, 42)
-            drlen = IIf(largeCircle, 1.3, 1)
+            enlargeRatio = IIf(largeCircle, 1.3, 1)
         End If
-        x2 = 128 : y2 = 256
+        width4Bmp = 128 : height4Bmp = 256
         cw = 123 : ch = 123 : x = 2
         ' The circle sits low (46) when superScriptLoc is 0 and higher (18) otherwise. The digit y
         ' values above are the regular ones plus 44 or 16, so the digits keep their place inside
         ' the circle.
         y = IIf(superScriptLoc = 0, 46, 18)
         If boldCircle Then
-            x2 += 2 : y2 += 2 : x += 2 : y += 2
+            width4Bmp += 2 : height4Bmp += 2 : x += 2 : y += 2
             cw -= 2 : ch -= 2
             fXi(0) += 1 : fYi(0) += 1
         End If
         If created4mRibbon Then
-            sd = scaleDpi : x2 *= sd : y2 *= sd
+            sd = scaleDpi : width4Bmp *= sd : height4Bmp *= sd
         Else
             sd = scaleDpi2 : fSizeS(0) *= sd
         End If
@@ -309,31 +309,31 @@ Partial Public Class MainForm
 
         cw -= sc * 2 : ch -= sc * 2
         If created4mRibbon Then
-            y2 -= sc * 2 * y2 / x2 : x2 -= sc * 2
+            height4Bmp -= sc * 2 * height4Bmp / width4Bmp : width4Bmp -= sc * 2
         Else
-            y2 -= sc * 2 * y2 / x2 / sd : x2 -= sc * 2 / sd
+            height4Bmp -= sc * 2 * height4Bmp / width4Bmp / sd : width4Bmp -= sc * 2 / sd
         End If
 
         ' An enlarged 3-digit circle shortens the canvas, and the inserted width is later
-        ' multiplied by drlen. For example, with x2 = 128 and y2 = 256 at drlen 1.3, the height
+        ' multiplied by enlargeRatio. For example, with width4Bmp = 128 and height4Bmp = 256 at enlargeRatio 1.3, the height
         ' becomes about 197.
-        y2 = y2 / drlen
+        height4Bmp = height4Bmp / enlargeRatio
 
-        oo = 0
-        If drlen > 1 Then
+        offs = 0
+        If enlargeRatio > 1 Then
             ' This shifts the circle and digits up to fit the shortened canvas. For example, 128 *
-            ' 0.3 / 2 - 2 = 17.2 is truncated to 17 here because oo is an Integer. oo is then
+            ' 0.3 / 2 - 2 = 17.2 is truncated to 17 here because offs is an Integer. offs is then
             ' passed to DrawDigitsSS as the offset.
-            oo = x2 * (drlen - 1)
-            oo = oo / 2 - 2
+            offs = width4Bmp * (enlargeRatio - 1)
+            offs = offs / 2 - 2
         End If
-        y -= oo
-        fYi(0) -= oo
+        y -= offs
+        fYi(0) -= offs
 
-        bmp = New Bitmap(x2, y2)
+        bmp = New Bitmap(width4Bmp, height4Bmp)
         gBmp = Graphics.FromImage(bmp)
         picPath = System.IO.Path.GetTempFileName()
-        m = New Imaging.Metafile(picPath, gBmp.GetHdc, New Rectangle(0, 0, x2, y2), MetafileFrameUnit.Pixel)
+        m = New Imaging.Metafile(picPath, gBmp.GetHdc, New Rectangle(0, 0, width4Bmp, height4Bmp), MetafileFrameUnit.Pixel)
         c = Color.FromArgb(co) : c2 = Color.FromArgb(co2)
         ' On the filled disc, digits in the circle colour would be invisible, so they are drawn
         ' white instead.
@@ -351,7 +351,7 @@ Partial Public Class MainForm
         g.DrawEllipse(p, New Rectangle(x, y, cw, ch))
 
         If Not noNum Then
-            Call DrawDigitsSS(g, len, num, oo, s2d, s3d, mr, md, fSizeS(0), fXi(0), fYi(0), sd, sc, boldCircle, boldNormal, superScriptLoc, fontName, c2)
+            Call DrawDigitsSS(g, len, num, offs, s2d, s3d, mr, md, fSizeS(0), fXi(0), fYi(0), sd, sc, boldCircle, boldNormal, superScriptLoc, fontName, c2)
         End If
         g.Save()
         g.Dispose()
@@ -365,13 +365,13 @@ Partial Public Class MainForm
             rng.Delete()
         End If
         shape = rng.InlineShapes.AddPicture(picPath, False, True, rng)
-        w = wdObj.CentimetersToPoints(width * drlen)
+        picWidth = wdObj.CentimetersToPoints(width * enlargeRatio)
 
         File.Delete(picPath)
         Try
             shape.LockAspectRatio = MsoTriState.msoTrue
-            shape.Width = w
-            shape.Height = w * y2 / x2
+            shape.Width = picWidth
+            shape.Height = picWidth * height4Bmp / width4Bmp
         Catch ex As Exception
 
         End Try
@@ -391,38 +391,38 @@ Partial Public Class MainForm
         Dim g, gBmp As Graphics
         Dim picPath As String
         Dim shape As Word.InlineShape
-        Dim sd, w As Single
-        Dim x, y, cw, ch, x2, y2 As Integer
+        Dim sd, picWidth As Single
+        Dim x, y, cw, ch, width4Bmp, height4Bmp As Integer
         Dim c, c2 As Color
         Dim m As Imaging.Metafile
         Dim p As Pen
-        Dim oo As Integer
+        Dim distanceOfLayers As Integer
         Dim offs As Single
         Dim len As Integer = num.Length
-        Dim drlen As Single
+        Dim enlargeRatio As Single
         If len = 1 Then
             fSizeS(0) = 82 : fXi(0) = 36
             fYi(0) = IIf(superScriptLoc = 0, 46, 18)
-            drlen = 1
+            enlargeRatio = 1
         ElseIf len = 2 Then
             fSizeS(0) = 68 : fXi(0) = 19
             fYi(0) = IIf(superScriptLoc = 0, 58, 30)
-            drlen = 1
+            enlargeRatio = 1
         Else
             fSizeS(0) = 52 : fXi(0) = 13
             fYi(0) = IIf(superScriptLoc = 0, 70, 42)
-            drlen = IIf(largeCircle, 1.3, 1)
+            enlargeRatio = IIf(largeCircle, 1.3, 1)
         End If
-        x2 = 128 : y2 = 256
+        width4Bmp = 128 : height4Bmp = 256
         cw = 123 : ch = 123 : x = 2
         y = IIf(superScriptLoc = 0, 46, 18)
         If boldCircle Then
-            x2 += 2 : y2 += 2 : x += 2 : y += 2
+            width4Bmp += 2 : height4Bmp += 2 : x += 2 : y += 2
             cw -= 2 : ch -= 2
             fXi(0) += 1 : fYi(0) += 1
         End If
         If created4mRibbon Then
-            sd = scaleDpi : x2 *= sd : y2 *= sd
+            sd = scaleDpi : width4Bmp *= sd : height4Bmp *= sd
         Else
             sd = scaleDpi2 : fSizeS(0) *= sd
         End If
@@ -433,35 +433,35 @@ Partial Public Class MainForm
 
         cw -= sc * 2 : ch -= sc * 2
         If created4mRibbon Then
-            y2 -= sc * 2 * y2 / x2 : x2 -= sc * 2
+            height4Bmp -= sc * 2 * height4Bmp / width4Bmp : width4Bmp -= sc * 2
         Else
-            y2 -= sc * 2 * y2 / x2 / sd : x2 -= sc * 2 / sd
+            height4Bmp -= sc * 2 * height4Bmp / width4Bmp / sd : width4Bmp -= sc * 2 / sd
         End If
 
-        y2 = y2 / drlen
+        height4Bmp = height4Bmp / enlargeRatio
 
         offs = 0
-        If drlen > 1 Then
+        If enlargeRatio > 1 Then
             ' This gives the same shift as the inverted version but stays fractional. For example,
-            ' x2 = 128 gives 17.2.
-            offs = x2 * (drlen - 1)
+            ' width4Bmp = 128 gives 17.2.
+            offs = width4Bmp * (enlargeRatio - 1)
             offs = offs / 2 - 2
         End If
         y -= offs
         fYi(0) -= offs
-        bmp = New Bitmap(x2, y2)
+        bmp = New Bitmap(width4Bmp, height4Bmp)
         gBmp = Graphics.FromImage(bmp)
         picPath = System.IO.Path.GetTempFileName()
-        m = New Imaging.Metafile(picPath, gBmp.GetHdc, New Rectangle(0, 0, x2, y2), MetafileFrameUnit.Pixel)
+        m = New Imaging.Metafile(picPath, gBmp.GetHdc, New Rectangle(0, 0, width4Bmp, height4Bmp), MetafileFrameUnit.Pixel)
         c = Color.FromArgb(co) : c2 = Color.FromArgb(co2)
         p = Nothing
-        Call FillParams4DoubleCircle(doubleCircle, boldCircle, c, sd, p, oo)
+        Call FillParams4DoubleCircle(doubleCircle, boldCircle, c, sd, p, distanceOfLayers)
         g = Graphics.FromImage(m)
         g.SmoothingMode = SmoothingMode.AntiAlias
         g.TextRenderingHint = TextRenderingHint.AntiAlias
         g.DrawEllipse(p, New Rectangle(x, y, cw, ch))
         If doubleCircle Then
-            x += oo : y += oo : cw -= 2 * oo : ch -= 2 * oo
+            x += distanceOfLayers : y += distanceOfLayers : cw -= 2 * distanceOfLayers : ch -= 2 * distanceOfLayers
             g.DrawEllipse(p, New Rectangle(x, y, cw, ch))
         End If
         If Not noNum Then
@@ -477,13 +477,13 @@ Partial Public Class MainForm
             rng.Delete()
         End If
         shape = rng.InlineShapes.AddPicture(picPath, False, True, rng)
-        w = wdObj.CentimetersToPoints(width * drlen)
+        picWidth = wdObj.CentimetersToPoints(width * enlargeRatio)
 
         File.Delete(picPath)
         Try
             shape.LockAspectRatio = MsoTriState.msoTrue
-            shape.Width = w
-            shape.Height = w * y2 / x2
+            shape.Width = picWidth
+            shape.Height = picWidth * height4Bmp / width4Bmp
         Catch ex As Exception
 
         End Try
@@ -534,11 +534,10 @@ Partial Public Class MainForm
     End Sub
 
     Private Function GetFontSizeAsSingle(fontSize As String) As Single
-        Dim fz As Single, ks As Collections.Generic.Dictionary(Of String, Single).KeyCollection
-        ks = dicFontSize.Keys
+        Dim fz As Single
         ' Named sizes are looked up in the dictionary. Anything else goes through VB's
         ' string-to-Single conversion, which throws for text that is neither a key nor a number.
-        If ks.Contains(Trim(fontSize)) Then
+        If dicFontSize.Keys.Contains(Trim(fontSize)) Then
             fz = dicFontSize(Trim(fontSize))
         Else
             fz = Trim(fontSize)
@@ -559,7 +558,7 @@ Partial Public Class MainForm
                                               ByRef color As Integer,
                                               ByRef color2 As Integer,
                                               ByRef inverse As Boolean,
-                                              ByRef largeCicle As Boolean,
+                                              ByRef largeCircle As Boolean,
                                               ByRef longCircle As Boolean,
                                               ByRef doubleCircle As Boolean,
                                               ByRef fillTens As Boolean,
@@ -568,16 +567,16 @@ Partial Public Class MainForm
                                               ByRef boldNormal As Boolean,
                                               ByRef superScriptLoc As Integer)
 
-        Dim fz1 As Single
+        Dim fontSize As Single
         With curTS.thesisFootNotes
             fontName = .fontName
-            fz1 = GetFontSizeAsSingle(.fontSizeFootnote)
+            fontSize = GetFontSizeAsSingle(.fontSizeFootnote)
             ss = .superScriptFootnote
             mr = .moveRight : md = .moveDown : s2d = .shrink2Digits : s3d = .shrink3Digits : sc = .shrinkCircle
             ' Both colours come from numberColor, so normal circles draw ring and digits alike,
             ' and inverted ones get white digits.
             color = .numberColor : color2 = .numberColor
-            inverse = .inverse : largeCicle = .largeCircle : longCircle = .longCircle : doubleCircle = .doubleCircle
+            inverse = .inverse : largeCircle = .largeCircle : longCircle = .longCircle : doubleCircle = .doubleCircle
             fillTens = .fillTens : fillHundreds = .fillHundreds
             boldCircle = .boldCircle : boldNormal = .boldNormal
             superScriptLoc = .superScriptLoc
@@ -585,9 +584,9 @@ Partial Public Class MainForm
         If ss Then
             ' The width is in centimetres, at 0.2 cm per 12 pt for superscript and 0.4 cm
             ' otherwise. For example, a 9 pt size gives 0.15 and 0.3.
-            width = Math.Round(0.2F * fz1 / 12, 2)
+            width = Math.Round(0.2F * fontSize / 12, 2)
         Else
-            width = Math.Round(0.4F * fz1 / 12, 2)
+            width = Math.Round(0.4F * fontSize / 12, 2)
         End If
     End Sub
 
