@@ -17,7 +17,7 @@ Partial Public Class MainForm
                                         ByRef width As Single, ByRef ss As Boolean, _
                                         ByRef mr As Single, ByRef md As Single, ByRef s2d As Single, ByRef s3d As Single, ByRef sc As Single, _
                                         ByRef color As Integer, ByRef color2 As Integer, ByRef inverse As Boolean, _
-                                        ByRef largeCicle As Boolean, ByRef longCircle As Boolean, ByRef doubleCircle As Boolean, _
+                                        ByRef largeCircle As Boolean, ByRef longCircle As Boolean, ByRef doubleCircle As Boolean, _
                                         ByRef fillTens As Boolean, ByRef fillHundreds As Boolean, ByRef boldCircle As Boolean, ByRef boldNormal As Boolean, _
                                         ByRef superScriptLoc As Integer)
         Dim fs As Single
@@ -33,7 +33,7 @@ Partial Public Class MainForm
             color = .circleColor
             color2 = .numberColor
             inverse = .inverse
-            largeCicle = .largeCircle
+            largeCircle = .largeCircle
             longCircle = .longCircle
             doubleCircle = .doubleCircle
             fillTens = .fillTens
@@ -54,7 +54,7 @@ Partial Public Class MainForm
     Private Sub FillParams4CircledNumFootnote2(ByRef curTS As TemplateSetup, ByRef fontName As String, _
                                         ByRef mr As Single, ByRef md As Single, ByRef s2d As Single, ByRef s3d As Single, ByRef sc As Single, _
                                         ByRef color As Integer, ByRef color2 As Integer, ByRef inverse As Boolean, ByRef fs As Single, _
-                                        ByRef largeCicle As Boolean, ByRef longCircle As Boolean, ByRef doubleCircle As Boolean, _
+                                        ByRef largeCircle As Boolean, ByRef longCircle As Boolean, ByRef doubleCircle As Boolean, _
                                         ByRef fillTens As Boolean, ByRef fillHundreds As Boolean, ByRef boldCircle As Boolean, ByRef boldNormal As Boolean, _
                                         ByRef superScriptLoc As Integer)
         ' This uses the footnote font size but the same remaining settings as the normal variants.
@@ -70,7 +70,7 @@ Partial Public Class MainForm
             color = .circleColor
             color2 = .numberColor
             inverse = .inverse
-            largeCicle = .largeCircle
+            largeCircle = .largeCircle
             longCircle = .longCircle
             doubleCircle = .doubleCircle
             fillTens = .fillTens
@@ -88,7 +88,7 @@ Partial Public Class MainForm
     Private Sub FillParams4CircledNumNormal2(ByRef curTS As TemplateSetup, ByRef fontName As String, _
                                         ByRef mr As Single, ByRef md As Single, ByRef s2d As Single, ByRef s3d As Single, ByRef sc As Single, _
                                         ByRef color As Integer, ByRef color2 As Integer, ByRef inverse As Boolean, ByRef fs As Single, _
-                                        ByRef largeCicle As Boolean, ByRef longCircle As Boolean, ByRef doubleCircle As Boolean, _
+                                        ByRef largeCircle As Boolean, ByRef longCircle As Boolean, ByRef doubleCircle As Boolean, _
                                         ByRef fillTens As Boolean, ByRef fillHundreds As Boolean, ByRef boldCircle As Boolean, ByRef boldNormal As Boolean, _
                                         ByRef superScriptLoc As Integer)
         With curTS.thesisFootNotes
@@ -102,7 +102,7 @@ Partial Public Class MainForm
             color = .circleColor
             color2 = .numberColor
             inverse = .inverse
-            largeCicle = .largeCircle
+            largeCircle = .largeCircle
             longCircle = .longCircle
             doubleCircle = .doubleCircle
             fillTens = .fillTens
@@ -227,8 +227,7 @@ Partial Public Class MainForm
         '遍历所有所选中的单元格，在其中的内容之前插入一个圆圈数字
         Dim oCells As Word.Cells = wdObj.Selection.Cells
         Dim oCell As Word.Cell
-        Dim iCount As Integer = oCells.Count
-        ShowPrgsForm(My.Resources.TadStrings.msgBatInsCircledNumbersOn, iCount, False, False)
+        ShowPrgsForm(My.Resources.TadStrings.msgBatInsCircledNumbersOn, oCells.Count, False, False)
         prgsForm.TopMost = True
         ' Setting TopMost and then clearing it brings the progress window to the front once
         ' without pinning it above other windows.
@@ -380,7 +379,7 @@ Partial Public Class MainForm
 
     Friend Sub InsertCircleSuperscriptWithSel(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean)
         Dim oSel As Word.Selection = wdObj.Selection
-        Dim oField2nd As Word.Field
+        Dim oField As Word.Field
         Dim oRng As Word.Range
         Dim xmlCode As String
         CustomRecordPause()
@@ -392,8 +391,8 @@ Partial Public Class MainForm
         ' The EQ field overstrikes its arguments centred (\o with \ac), so the circle drawn before
         ' the comma and the saved selection put back after it share one spot. Changing this code
         ' text shifts every character count used below.
-        oField2nd = oSel.Document.Fields.Add(oSel.Range, Word.WdFieldType.wdFieldEmpty, "eq \o\ac(,)", False)
-        oField2nd.ShowCodes = True
+        oField = oSel.Document.Fields.Add(oSel.Range, Word.WdFieldType.wdFieldEmpty, "eq \o\ac(,)", False)
+        oField.ShowCodes = True
         oSel.MoveLeft(Word.WdUnits.wdCharacter, 2)    '光标定位到域结果起始处
         oSel.Delete(Word.WdUnits.wdCharacter, 1) '删除默认的"#"号
         oSel.MoveLeft(Word.WdUnits.wdCharacter, 2)    '光标定位到域结果起始处
@@ -406,23 +405,23 @@ Partial Public Class MainForm
         ' RemoveParaSign runs in Word only, never in WPS.
         If Not wpsVersion Then RemoveParaSign(oSel.Range)
         oSel.MoveRight(Word.WdUnits.wdCharacter, 2)
-        oRng = oField2nd.Code
+        oRng = oField.Code
         ' The whole field code is raised, so circle and content move up together.
         oRng.Font.Superscript = True
-        oField2nd.ShowCodes = False
+        oField.ShowCodes = False
         oSel = Nothing
     End Sub
 
     Friend Sub InsertCircledWithSel(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean)
         Dim oSel As Word.Selection = wdObj.Selection
-        Dim oField2nd As Word.Field
+        Dim oField As Word.Field
         Dim xmlCode As String
         CustomRecordPause()
         xmlCode = oSel.WordOpenXML
         CustomRecordResume()
         oSel.Delete()
-        oField2nd = oSel.Document.Fields.Add(oSel.Range, Word.WdFieldType.wdFieldEmpty, "eq \o\ac(,)", False)
-        oField2nd.ShowCodes = True
+        oField = oSel.Document.Fields.Add(oSel.Range, Word.WdFieldType.wdFieldEmpty, "eq \o\ac(,)", False)
+        oField.ShowCodes = True
         ' The two branches use different cursor counts; only the Word branch deletes a character
         ' from the field code before inserting.
         If wpsVersion Then
@@ -445,7 +444,7 @@ Partial Public Class MainForm
 
             oSel.MoveRight(Word.WdUnits.wdCharacter, 2)
         End If
-        oField2nd.ShowCodes = False
+        oField.ShowCodes = False
         oSel = Nothing
     End Sub
 
@@ -547,7 +546,7 @@ Partial Public Class MainForm
         Return wdObj.Selection.StoryType <> Word.WdStoryType.wdMainTextStory
     End Function
 
-    Private Sub AddCR4FootNoteCircledNum(ByVal rng2 As Microsoft.Office.Interop.Word.Range)
+    Private Sub AddCR4FootNoteCircledNum(ByVal numRng As Microsoft.Office.Interop.Word.Range)
         Dim fontName As String = ""
         Dim color As Integer
         Dim color2 As Integer
@@ -571,7 +570,7 @@ Partial Public Class MainForm
         Dim rng As Microsoft.Office.Interop.Word.Range
         Dim sel As Microsoft.Office.Interop.Word.Selection = wdObj.Selection
         rng = sel.Range
-        Dim numString As String = rng2.Text
+        Dim numString As String = numRng.Text
         ' Integer.Parse throws if the text is empty or holds anything but an optional sign and
         ' digits, and it overflows past 2147483647.
         Dim num As Integer = Integer.Parse(numString)
@@ -619,15 +618,11 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub ShowMsgAddEndNoteInWrongPlace()
-        Dim info As Object
-        info = IIf(wpsVersion, My.Resources.TadStrings.msgNoteWPS, My.Resources.TadStrings.msgNoteWord)
-        TadShowMsg(My.Resources.TadStrings.msgAddEndNoteInWrongPlace, info, MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+        TadShowMsg(My.Resources.TadStrings.msgAddEndNoteInWrongPlace, IIf(wpsVersion, My.Resources.TadStrings.msgNoteWPS, My.Resources.TadStrings.msgNoteWord), MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
     End Sub
 
     Private Sub ShowMsgAddFootNoteInWrongPlace()
-        Dim info As Object
-        info = IIf(wpsVersion, My.Resources.TadStrings.msgNoteWPS, My.Resources.TadStrings.msgNoteWord)
-        TadShowMsg(My.Resources.TadStrings.msgAddFootNoteInWrongPlace, info, MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+        TadShowMsg(My.Resources.TadStrings.msgAddFootNoteInWrongPlace, IIf(wpsVersion, My.Resources.TadStrings.msgNoteWPS, My.Resources.TadStrings.msgNoteWord), MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
     End Sub
 
     Private Function GetBmName4mCrField(ByVal fldText As String) As String
@@ -643,18 +638,17 @@ Partial Public Class MainForm
     End Function
     Private Function GetFld4mInnerRngV0(ByVal rng As Word.Range) As Word.Field
 
-        Dim paraRng As Word.Paragraph = rng.Paragraphs(1)
-        Dim prgsList As Word.Fields = paraRng.Range.Fields
+        Dim flds As Word.Fields = rng.Paragraphs(1).Range.Fields
         Dim ifld As Word.Field
-        Dim bmStart As Integer
-        Dim bmEnd As Integer
-        For Each ifld In prgsList
-            bmStart = ifld.Code.Start
-            bmEnd = ifld.Result.End
+        Dim fldStart As Integer
+        Dim fldEnd As Integer
+        For Each ifld In flds
+            fldStart = ifld.Code.Start
+            fldEnd = ifld.Result.End
             ' Only fields in the first paragraph of rng are checked. A range counts as inside a
             ' field when it starts no earlier than one character before the code and ends before
             ' the result ends; the first such field in collection order wins.
-            If rng.Start >= bmStart - 1 AndAlso rng.End < bmEnd Then
+            If rng.Start >= fldStart - 1 AndAlso rng.End < fldEnd Then
                 Return ifld
             End If
         Next
