@@ -111,21 +111,21 @@ Partial Public Class MainForm
 		Dim lenLT As Integer
 		Dim lenTT As Integer
 		Dim temArray() As String
-		Dim rx As System.Text.RegularExpressions.Regex
-		Dim rxt As System.Text.RegularExpressions.Regex
-		Dim rxSltsp As System.Text.RegularExpressions.Regex
-		Dim rxTtlsp As System.Text.RegularExpressions.Regex
+		Dim rxSpaces As System.Text.RegularExpressions.Regex
+		Dim rxTabs As System.Text.RegularExpressions.Regex
+		Dim rxSpacesTabs As System.Text.RegularExpressions.Regex
+		Dim rxTabsSpaces As System.Text.RegularExpressions.Regex
 		Dim temArrayLT() As String
 		Dim temArrayTT() As String
 		Dim rs As String
-        rx = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textSpace & "\*\d+$")
-		rxt = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textTab & "\*\d+$")
+        rxSpaces = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textSpace & "\*\d+$")
+		rxTabs = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textTab & "\*\d+$")
 
-        rxSltsp = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textSpace & "\*\d+\+" & My.Resources.TadStrings.textTab & "\*\d+$")
-        rxTtlsp = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textTab & "\*\d+\+" & My.Resources.TadStrings.textSpace & "\*\d+$")
+        rxSpacesTabs = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textSpace & "\*\d+\+" & My.Resources.TadStrings.textTab & "\*\d+$")
+        rxTabsSpaces = New System.Text.RegularExpressions.Regex("^" & My.Resources.TadStrings.textTab & "\*\d+\+" & My.Resources.TadStrings.textSpace & "\*\d+$")
 
         rs = ""
-        If rx.IsMatch(trailing) Then
+        If rxSpaces.IsMatch(trailing) Then
             temArray = trailing.Split(New String() {"*"}, StringSplitOptions.RemoveEmptyEntries)
             If temArray(1) = "1" Then
                 Return My.Resources.TadStrings.cboTextSpace
@@ -135,7 +135,7 @@ Partial Public Class MainForm
                     rs = rs & " "
                 Next
             End If
-        ElseIf rxt.IsMatch(trailing) Then
+        ElseIf rxTabs.IsMatch(trailing) Then
             temArray = trailing.Split(New String() {"*"}, StringSplitOptions.RemoveEmptyEntries)
             If temArray(1) = "1" Then
                 Return My.Resources.TadStrings.cboTextTab
@@ -145,7 +145,7 @@ Partial Public Class MainForm
                     rs = rs & vbTab
                 Next
             End If
-        ElseIf rxSltsp.IsMatch(trailing) Then
+        ElseIf rxSpacesTabs.IsMatch(trailing) Then
             temArray = trailing.Split(New String() {"+"}, StringSplitOptions.RemoveEmptyEntries)
             temArrayLT = temArray(0).Split(New String() {"*"}, StringSplitOptions.RemoveEmptyEntries)
             temArrayTT = temArray(1).Split(New String() {"*"}, StringSplitOptions.RemoveEmptyEntries)
@@ -157,7 +157,7 @@ Partial Public Class MainForm
             For i = 1 To lenTT
                 rs = rs & vbTab
             Next
-        ElseIf rxTtlsp.IsMatch(trailing) Then
+        ElseIf rxTabsSpaces.IsMatch(trailing) Then
             temArray = trailing.Split(New String() {"+"}, StringSplitOptions.RemoveEmptyEntries)
             temArrayLT = temArray(0).Split(New String() {"*"}, StringSplitOptions.RemoveEmptyEntries)
             temArrayTT = temArray(1).Split(New String() {"*"}, StringSplitOptions.RemoveEmptyEntries)
@@ -446,14 +446,12 @@ Partial Public Class MainForm
 		il = ils.AddPicture(fileNm, False, True, rng)
 		Dim ht As Single
 		ht = wdObj.CentimetersToPoints(width)
-		Dim wd As Single
 		ils = Nothing
 		System.IO.File.Delete(fileNm)
 		Try
 			il.LockAspectRatio = Microsoft.Office.Core.MsoTriState.msoTrue
 			il.Height = ht
-			wd = ht * width4Bmp / height4Bmp
-			il.Width = wd
+			il.Width = ht * width4Bmp / height4Bmp
 		Catch exp As Exception
 		End Try
 	End Sub
@@ -615,14 +613,12 @@ Partial Public Class MainForm
         il = ils.AddPicture(fileNm, False, True, rng)
         Dim ht As Single
         ht = wdObj.CentimetersToPoints(width)
-        Dim wd As Single
         ils = Nothing
         System.IO.File.Delete(fileNm)
         Try
             il.LockAspectRatio = Microsoft.Office.Core.MsoTriState.msoTrue
             il.Height = ht
-            wd = ht * width4Bmp / height4Bmp
-            il.Width = wd
+            il.Width = ht * width4Bmp / height4Bmp
         Catch exp As Exception
         End Try
     End Sub
