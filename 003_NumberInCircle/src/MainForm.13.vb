@@ -19,10 +19,8 @@ Partial Public Class MainForm
                 Return True
             End If
         Else
-            Dim result As Boolean
-
-            Dim ehteRng As Word.Range = rng.Duplicate
-            Dim acvRng As Word.Range
+            Dim origRng As Word.Range = rng.Duplicate
+            Dim fieldRng As Word.Range
 
             ' Collapsing to the start and searching backwards for "^d" finds the nearest field
             ' opening brace before the range.
@@ -33,11 +31,10 @@ Partial Public Class MainForm
 
                 .Forward = False
                 .Wrap = Word.WdFindWrap.wdFindStop
-                result = .Execute()
-                If (result) Then
-                    acvRng = rng.Duplicate
+                If (.Execute()) Then
+                    fieldRng = rng.Duplicate
                     ' True only when the original range lies entirely inside the found field.
-                    If (ehteRng.InRange(acvRng)) Then
+                    If (origRng.InRange(fieldRng)) Then
                         Return True
                     End If
                 End If
@@ -65,10 +62,10 @@ Partial Public Class MainForm
     End Function
 
     Private Function GetRng4CircledNumbersCrWord(ByVal rng As Word.Range) As Word.Range
-        Dim result As Boolean, ret As Boolean
+        Dim innerFound As Boolean, outerFound As Boolean
 
-        Dim ehteRng As Word.Range = rng.Duplicate
-        Dim acvRng As Word.Range
+        Dim origRng As Word.Range = rng.Duplicate
+        Dim fieldRng As Word.Range
 
         ' This mutates the caller's range. Callers pass a Duplicate.
         rng.Collapse(Word.WdCollapseDirection.wdCollapseStart)
@@ -78,21 +75,21 @@ Partial Public Class MainForm
             .Forward = False
             .Wrap = Word.WdFindWrap.wdFindStop
             ' The first backward search finds the inner field's opening brace.
-            result = .Execute
-            If (result) Then
+            innerFound = .Execute
+            If (innerFound) Then
                 ' Collapsing before the found brace makes the next backward search skip it and
                 ' reach the outer field's brace. If the first search failed, the second result is
                 ' ignored.
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseStart)
             End If
-            ret = .Execute()
-            If (result) Then
-                If (ret) Then
-                    acvRng = rng.Duplicate
+            outerFound = .Execute()
+            If (innerFound) Then
+                If (outerFound) Then
+                    fieldRng = rng.Duplicate
                     ' The outer field is returned only if it encloses the original match.
                     ' Otherwise the match is not wrapped and Nothing is returned.
-                    If (ehteRng.InRange(acvRng)) Then
-                        Return acvRng
+                    If (origRng.InRange(fieldRng)) Then
+                        Return fieldRng
                     End If
                 End If
             End If
@@ -138,7 +135,7 @@ Partial Public Class MainForm
 
     Friend Sub SortSeqCircledNumbersGo()
         Dim errConstStr As String, promptStr As String
-        Dim doc As Word.Document, rng As Word.Range, acvRng As Word.Range, eumRng As Word.Range
+        Dim doc As Word.Document, rng As Word.Range, foundRng As Word.Range, circleRng As Word.Range
         Dim num As Integer
 
         doc = wdObj.ActiveDocument
@@ -152,15 +149,15 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
+                foundRng = rng.Duplicate
                 ' Collapsing past the match before any insertion keeps the next Execute moving
                 ' forward and stops it from finding the same match again.
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
-                eumRng = GetRng4CircledNumbersCr(acvRng)
+                circleRng = GetRng4CircledNumbersCr(foundRng)
                 ' The first unwrapped match ends the whole run. Numbers circled before it stay
                 ' changed.
-                If (IsNothing(eumRng)) Then
+                If (IsNothing(circleRng)) Then
                     errConstStr = My.Resources.TadStrings.msgCircleSeqNumFailed
 
                     promptStr = IIf(wpsVersion, My.Resources.TadStrings.msgPromptWPS, My.Resources.TadStrings.msgPromptWord)
@@ -168,15 +165,15 @@ Partial Public Class MainForm
                     Exit While
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num > 0) Then
-                    InsertCircledNum(num, False, eumRng)
+                    InsertCircledNum(num, False, circleRng)
                     ' As in the Cr routines, the old drawing after the new one goes (WPS deletes it first).
                     If (Not wpsVersion) Then
-                        eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                        eumRng.Delete()
+                        circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                        circleRng.Delete()
                     End If
                 End If
 
@@ -187,7 +184,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub SortEntCircledNumbersCr4AllGo()
-        Dim doc As Word.Document, rng As Word.Range, eumRng As Word.Range, acvRng As Word.Range
+        Dim doc As Word.Document, rng As Word.Range, circleRng As Word.Range, foundRng As Word.Range
         Dim fld As Word.Field, fldRng As Word.Range
         Dim num As Integer
 
@@ -202,40 +199,40 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
+                foundRng = rng.Duplicate
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
                 ' Matches that are not endnote references are skipped. These are treated as
                 ' footnote NOTEREFs or other references.
-                If (Not IsRngInEndnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInEndnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
                 ' A reference without an outer field gets new braces built around its inner field.
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
                     ' InsertAfter grows the range over the new space. The MoveEnd that follows
                     ' shrinks it back so the space stays outside.
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 ' Only 1 to 999 are circled. Anything else is left untouched.
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
                 ' False is used for references in the main text. The note-story pass below passes
                 ' True.
-                InsertCircledNum(num, False, eumRng)
+                InsertCircledNum(num, False, circleRng)
                 ' The cleanup after insertion runs only in Word. WPS keeps the range as inserted.
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
@@ -253,31 +250,31 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
+                foundRng = rng.Duplicate
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                If (Not IsRngInEndnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInEndnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
-                InsertCircledNum(num, True, eumRng)
+                InsertCircledNum(num, True, circleRng)
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
@@ -285,7 +282,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub SortFntCircledNumbersCr4AllGo()
-        Dim doc As Word.Document, rng As Word.Range, eumRng As Word.Range, acvRng As Word.Range
+        Dim doc As Word.Document, rng As Word.Range, circleRng As Word.Range, foundRng As Word.Range
         Dim fld As Word.Field, fldRng As Word.Range
         Dim num As Integer
 
@@ -300,31 +297,31 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
+                foundRng = rng.Duplicate
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                If (Not IsRngInFootnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInFootnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
-                InsertCircledNum(num, False, eumRng)
+                InsertCircledNum(num, False, circleRng)
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
@@ -342,31 +339,31 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
+                foundRng = rng.Duplicate
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                If (Not IsRngInFootnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInFootnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
-                InsertCircledNum(num, True, eumRng)
+                InsertCircledNum(num, True, circleRng)
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
@@ -592,7 +589,7 @@ Partial Public Class MainForm
     ''' in rngNormal4CrSort and rngEnts4CrSort. A match outside them ends its pass.
     ''' </summary>
     Private Sub SortEntCircledNumbersCr4SelectedGo()
-        Dim rng As Word.Range, eumRng As Word.Range, acvRng As Word.Range
+        Dim rng As Word.Range, circleRng As Word.Range, foundRng As Word.Range
         Dim fld As Word.Field, fldRng As Word.Range
         Dim num As Integer
         Dim rngNormal As Word.Range = rngNormal4CrSort.Duplicate
@@ -607,32 +604,32 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
-                If (Not acvRng.InRange(rngNormal)) Then Exit While
+                foundRng = rng.Duplicate
+                If (Not foundRng.InRange(rngNormal)) Then Exit While
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                If (Not IsRngInEndnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInEndnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
-                InsertCircledNum(num, False, eumRng)
+                InsertCircledNum(num, False, circleRng)
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
@@ -649,32 +646,32 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
-                If (Not acvRng.InRange(rngEnts)) Then Exit While
+                foundRng = rng.Duplicate
+                If (Not foundRng.InRange(rngEnts)) Then Exit While
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                If (Not IsRngInEndnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInEndnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
-                InsertCircledNum(num, True, eumRng)
+                InsertCircledNum(num, True, circleRng)
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
@@ -682,7 +679,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub SortFntCircledNumbersCr4SelectedGo()
-        Dim rng As Word.Range, eumRng As Word.Range, acvRng As Word.Range
+        Dim rng As Word.Range, circleRng As Word.Range, foundRng As Word.Range
         Dim fld As Word.Field, fldRng As Word.Range
         Dim num As Integer
         Dim rngNormal As Word.Range = rngNormal4CrSort.Duplicate
@@ -697,32 +694,32 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
-                If (Not acvRng.InRange(rngNormal)) Then Exit While
+                foundRng = rng.Duplicate
+                If (Not foundRng.InRange(rngNormal)) Then Exit While
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                If (Not IsRngInFootnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInFootnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
-                InsertCircledNum(num, False, eumRng)
+                InsertCircledNum(num, False, circleRng)
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
@@ -739,32 +736,32 @@ Partial Public Class MainForm
             .Wrap = Word.WdFindWrap.wdFindStop
 
             While .Execute()
-                acvRng = rng.Duplicate
-                If (Not acvRng.InRange(rngFnts)) Then Exit While
+                foundRng = rng.Duplicate
+                If (Not foundRng.InRange(rngFnts)) Then Exit While
                 rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                If (Not IsRngInFootnoteCr(acvRng)) Then Continue While
+                If (Not IsRngInFootnoteCr(foundRng)) Then Continue While
 
-                eumRng = GetRng4CircledNumbersCr(acvRng.Duplicate)
-                If (IsNothing(eumRng)) Then
-                    fldRng = GetFieldRng4mInnerRng(acvRng.Duplicate)
+                circleRng = GetRng4CircledNumbersCr(foundRng.Duplicate)
+                If (IsNothing(circleRng)) Then
+                    fldRng = GetFieldRng4mInnerRng(foundRng.Duplicate)
 
                     fld = AddFieldBraces4Rng(fldRng)
-                    eumRng = fld.Code
+                    circleRng = fld.Code
 
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
-                    eumRng.InsertAfter(" ")
-                    eumRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    circleRng.InsertAfter(" ")
+                    circleRng.MoveEnd(Word.WdUnits.wdCharacter, -1)
                 End If
 
-                num = GetNum4CircledNumbersCr(eumRng)
-                eumRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                num = GetNum4CircledNumbersCr(circleRng)
+                circleRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
                 If (num <= 0 OrElse num >= 1000) Then Continue While
 
-                InsertCircledNum(num, True, eumRng)
+                InsertCircledNum(num, True, circleRng)
                 If (Not wpsVersion) Then
-                    eumRng.MoveStart(Word.WdUnits.wdCharacter, 1)
-                    eumRng.Delete()
+                    circleRng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                    circleRng.Delete()
                 End If
 
             End While
