@@ -71,31 +71,31 @@ Partial Public Class MainForm
     Private Sub SetLineSpacing(ByVal paraFormat As Word.ParagraphFormat, _
                                ByVal lineSpacingValue As Decimal, _
                                ByVal lineSpacingUnit As Integer)
-        Dim fff As Single
+        Dim spacingPts As Single
         With paraFormat
             If lineSpacingUnit = 0 Then
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
-                fff = CSng(lineSpacingValue)
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = CSng(lineSpacingValue)
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
             ElseIf lineSpacingUnit = 1 Then
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceMultiple
                 ' LinesToPoints turns lines into points at 12 pt per line, and the Multiple rule
                 ' reads that back as a multiple. For example, 1.5 gives 18 pt, which is 1.5×
                 ' spacing.
-                fff = wdObj.LinesToPoints(CSng(lineSpacingValue))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.LinesToPoints(CSng(lineSpacingValue))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
             ElseIf lineSpacingUnit = 2 Then
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
-                fff = wdObj.InchesToPoints(CSng(lineSpacingValue))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.InchesToPoints(CSng(lineSpacingValue))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
             ElseIf lineSpacingUnit = 3 Then
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
-                fff = wdObj.CentimetersToPoints(CSng(lineSpacingValue))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.CentimetersToPoints(CSng(lineSpacingValue))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
             ElseIf lineSpacingUnit = 4 Then
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
-                fff = wdObj.MillimetersToPoints(CSng(lineSpacingValue))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.MillimetersToPoints(CSng(lineSpacingValue))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
             Else
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceExactly
                 .LineSpacing = CSng(lineSpacingValue)
@@ -220,7 +220,7 @@ Partial Public Class MainForm
         Dim sau As Integer = tps.spaceAfterUnit
         Dim lu As Integer = tps.lineSpacingUnit
 
-        Dim fff As Single
+        Dim spacingPts As Single
         With paraFormat
             If sbu = 0 Then
                 .SpaceBefore = CSng(sb)
@@ -254,24 +254,24 @@ Partial Public Class MainForm
                 .SpaceAfterAuto = True
             End If
             If lu = 0 Then
-                fff = CSng(lv)
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = CSng(lv)
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             ElseIf lu = 1 Then
-                fff = wdObj.LinesToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.LinesToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceMultiple
             ElseIf lu = 2 Then
-                fff = wdObj.InchesToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.InchesToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             ElseIf lu = 3 Then
-                fff = wdObj.CentimetersToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.CentimetersToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             ElseIf lu = 4 Then
-                fff = wdObj.MillimetersToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.MillimetersToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             Else
                 .LineSpacing = CSng(lv)
@@ -333,7 +333,7 @@ Partial Public Class MainForm
         Dim sau As Integer = tps.spaceAfterUnit
         Dim lu As Integer = tps.lineSpacingUnit
 
-        Dim fff As Single
+        Dim spacingPts As Single
         With para
             If sbu = 0 Then
                 .SpaceBefore = CSng(sb)
@@ -366,24 +366,24 @@ Partial Public Class MainForm
                 .SpaceAfterAuto = True
             End If
             If lu = 0 Then
-                fff = CSng(lv)
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = CSng(lv)
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             ElseIf lu = 1 Then
-                fff = wdObj.LinesToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.LinesToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceMultiple
             ElseIf lu = 2 Then
-                fff = wdObj.InchesToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.InchesToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             ElseIf lu = 3 Then
-                fff = wdObj.CentimetersToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.CentimetersToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             ElseIf lu = 4 Then
-                fff = wdObj.MillimetersToPoints(CSng(lv))
-                .LineSpacing = IIf(fff < 0.7, 0.7, fff)
+                spacingPts = wdObj.MillimetersToPoints(CSng(lv))
+                .LineSpacing = IIf(spacingPts < 0.7, 0.7, spacingPts)
                 .LineSpacingRule = WdLineSpacing.wdLineSpaceAtLeast
             Else
                 .LineSpacing = CSng(lv)
@@ -446,9 +446,7 @@ Partial Public Class MainForm
         ' Index 0 to 8 maps to heading1Style to heading9Style, and each entry holds every pattern
         ' for that level.
         For i = 0 To 8
-            Dim h As ThesisHeadingStyle = hs(i)
-            Dim rs() As String = GetRegStrs(h)
-            lst.Add(rs)
+            lst.Add(GetRegStrs(hs(i)))
         Next
         Return lst
     End Function
@@ -499,8 +497,8 @@ Partial Public Class MainForm
             Case Else
                 numStr = "[零壹贰叁肆伍陆柒捌玖拾]{1,5}"
         End Select
-        Dim RegStr_(0) As String
-        Dim i_RegStr As Integer = 0
+        Dim regStrs(0) As String
+        Dim regStrCount As Integer = 0
         For Each lm As String In leftModi
             ' An empty modifier segment, which also comes from a trailing ';', gives just optional
             ' whitespace.
@@ -512,14 +510,14 @@ Partial Public Class MainForm
                 ' The pattern has no '$', so it only has to match the start of the text and
                 ' anything may follow.
                 Dim rs As String = leftRegStr & numStr & rightRegStr
-                If Not RegStr_.Contains(rs) Then
-                    ReDim Preserve RegStr_(i_RegStr)
-                    RegStr_(i_RegStr) = rs
-                    i_RegStr += 1
+                If Not regStrs.Contains(rs) Then
+                    ReDim Preserve regStrs(regStrCount)
+                    regStrs(regStrCount) = rs
+                    regStrCount += 1
                 End If
             Next
         Next
-        Return RegStr_
+        Return regStrs
     End Function
     Private Function IsRegMatch(ByVal str As String, ByVal regStr As String) As Boolean
         ' A new Regex is built on every call. A Nothing str makes IsMatch throw.
