@@ -192,8 +192,7 @@ Partial Public Class MainForm
                 Return TAD.MultiFigLayoutSelInfo.InlineShapes2toInfinity
             End If
         Else '浮动型图形
-            Dim iShapeCount As Integer = wdSel.ShapeRange.Count
-            If iShapeCount > 1 Then
+            If wdSel.ShapeRange.Count > 1 Then
                 Return TAD.MultiFigLayoutSelInfo.ShapeRanges2toInfinity
             End If
         End If

@@ -133,7 +133,7 @@ Partial Public Class MainForm
 
     Public Sub AddinInsertCircledNum()
         Dim num As Integer
-        Dim ss2 As Boolean
+        Dim superScript As Boolean
         Dim noNum As Boolean
         Dim seqField As Boolean
         Dim seqName As String
@@ -144,7 +144,7 @@ Partial Public Class MainForm
             ' Validation runs before the other options are read. An invalid number leaves the
             ' selection untouched.
             If Not CheckValid4CircledNumInsertion(num) Then Exit Sub
-            ss2 = .superScript
+            superScript = .superScript
             noNum = .noNum
             seqField = .seqField
             seqName = .seqName
@@ -154,9 +154,9 @@ Partial Public Class MainForm
         ' caret inserts one number, and any other selection is wrapped in a circle. Auto-increment
         ' applies only to the collapsed-caret case.
         If mf.IsMultiParasSelected Then
-            mf.AddinBatchInsertCircledNumWrapper(num, ss2, noNum)
+            mf.AddinBatchInsertCircledNumWrapper(num, superScript, noNum)
         ElseIf mf.IsSelCollapsed Then
-            mf.AddinInsertCircledNumWrapper(num, ss2, noNum, seqField, seqName)
+            mf.AddinInsertCircledNumWrapper(num, superScript, noNum, seqField, seqName)
             With mf.CircleNum
                 If .autoIncre Then
                     ' The number stops at 999. For example, 998 becomes 999, and 999 stays 999 on
@@ -168,15 +168,15 @@ Partial Public Class MainForm
                 End If
             End With
         Else
-            mf.AddinInsertCircleWithSelWrapper(num, ss2, True)
+            mf.AddinInsertCircleWithSelWrapper(num, superScript, True)
         End If
     End Sub
 
-    Friend Sub AddinBatchInsertCircledNumWrapper(num As Integer, ss2 As Boolean, noNum As Boolean)
+    Friend Sub AddinBatchInsertCircledNumWrapper(num As Integer, superScript As Boolean, noNum As Boolean)
 
         Me.AddinPreTad("NIC_BatInsCircledNum")
         Try
-            BatchInsertCircledNum(num, ss2, noNum)
+            BatchInsertCircledNum(num, superScript, noNum)
             ' AddinPostTad gets True on success and False after an exception has been shown.
             Me.AddinPostTad(True)
         Catch ex As Exception
@@ -186,11 +186,11 @@ Partial Public Class MainForm
         End Try
     End Sub
 
-    Friend Sub AddinInsertCircledNumWrapper(num As Integer, ss2 As Boolean, noNum As Boolean, seqField As Boolean, seqName As String)
+    Friend Sub AddinInsertCircledNumWrapper(num As Integer, superScript As Boolean, noNum As Boolean, seqField As Boolean, seqName As String)
 
         Me.AddinPreTad("NIC_InsCircledNum")
         Try
-            InsertCircledNum(num, ss2, noNum, seqField, seqName)
+            InsertCircledNum(num, superScript, noNum, seqField, seqName)
             Me.AddinPostTad(True)
         Catch ex As Exception
             Dim msgTitle = IIf(mf.wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
@@ -199,11 +199,11 @@ Partial Public Class MainForm
         End Try
     End Sub
 
-    Friend Sub AddinInsertCircleWithSelWrapper(num As Integer, ss2 As Boolean, noNum As Boolean)
+    Friend Sub AddinInsertCircleWithSelWrapper(num As Integer, superScript As Boolean, noNum As Boolean)
 
         Me.AddinPreTad("NIC_InsCircledNumWithSel")
         Try
-            InsertCircledWithSel(num, ss2, noNum)
+            InsertCircledWithSel(num, superScript, noNum)
             Me.AddinPostTad(True)
         Catch ex As Exception
             Dim msgTitle = IIf(mf.wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
@@ -546,7 +546,7 @@ Partial Public Class MainForm
     ''' Each MouseDown on a separator attaches one Closing handler. That handler cancels the next
     ''' close and then detaches itself, so clicking a separator leaves the drop-down open.
     ''' </summary>
-    Private Sub ToolStripSeparator1_MouseDown(sender As Object, e As MouseEventArgs) Handles ToolStripSeparator8.MouseDown, ToolStripSeparator22.MouseDown
+    Private Sub ToolStripSeparator_MouseDown(sender As Object, e As MouseEventArgs) Handles ToolStripSeparator8.MouseDown, ToolStripSeparator22.MouseDown
         Dim sp = CType(sender, ToolStripSeparator)
         Dim tssParent = CType(sp.GetCurrentParent, ToolStripDropDown)
 
