@@ -245,11 +245,11 @@ Partial Public Class MainForm
     ''' Uses the NoSetPopUpAllowed pre/post pair; the two must match on every path, including the
     ''' catch.
     ''' </summary>
-    Friend Sub BatchInsertCircledNumWrapper(ByVal num As Integer, ByVal ss2 As Boolean, ByVal noNum As Boolean)
+    Friend Sub BatchInsertCircledNumWrapper(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean)
         Dim promptWho As Object = IIf(TAD.mf.wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         preTadNoSetPopUpAllowed("NIC_BatInsCircledNum")
         Try
-            BatchInsertCircledNum(num, ss2, noNum)
+            BatchInsertCircledNum(num, superScript, noNum)
             postTadNoSetPopUpAllowed(True)
         Catch ex As Exception
             TadShowMsg(ex.Message, promptWho, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
@@ -257,12 +257,12 @@ Partial Public Class MainForm
         End Try
     End Sub
 
-    Friend Sub InsertCircledNumWrapper(ByVal num As Integer, ByVal ss2 As Boolean, ByVal noNum As Boolean, _
+    Friend Sub InsertCircledNumWrapper(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean, _
                                        ByVal seqField As Boolean, ByVal seqName As String)
         Dim promptWho As Object = IIf(TAD.mf.wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         preTadNoSetPopUpAllowed("NIC_InsCircledNum")
         Try
-            InsertCircledNum(num, ss2, noNum, seqField, seqName)
+            InsertCircledNum(num, superScript, noNum, seqField, seqName)
             postTadNoSetPopUpAllowed(True)
         Catch ex As Exception
             TadShowMsg(ex.Message, promptWho, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
@@ -270,11 +270,11 @@ Partial Public Class MainForm
         End Try
     End Sub
 
-    Friend Sub InsertCircleWithSelWrapper(ByVal num As Integer, ByVal ss2 As Boolean, ByVal noNum As Boolean)
+    Friend Sub InsertCircleWithSelWrapper(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean)
         Dim promptWho As Object = IIf(TAD.mf.wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
         preTadNoSetPopUpAllowed("NIC_InsCircledNumWithSel")
         Try
-            InsertCircledWithSel(num, ss2, noNum)
+            InsertCircledWithSel(num, superScript, noNum)
             postTadNoSetPopUpAllowed(True)
         Catch ex As Exception
             TadShowMsg(ex.Message, promptWho, MessageBoxButtons.OK, MessageBoxIcon.Information, Me)

@@ -14,7 +14,7 @@ Partial Public Class MainForm
 
     '输入调用参数
     Private Sub FillParams4CircledNumNormal(ByRef curTS As TemplateSetup, ByRef fontName As String, _
-                                        ByRef width As Single, ByRef ss As Boolean, _
+                                        ByRef width As Single, ByRef superScript As Boolean, _
                                         ByRef mr As Single, ByRef md As Single, ByRef s2d As Single, ByRef s3d As Single, ByRef sc As Single, _
                                         ByRef color As Integer, ByRef color2 As Integer, ByRef inverse As Boolean, _
                                         ByRef largeCircle As Boolean, ByRef longCircle As Boolean, ByRef doubleCircle As Boolean, _
@@ -24,7 +24,7 @@ Partial Public Class MainForm
         With curTS.thesisFootNotes
             fontName = .fontName
             fs = GetFontSizeAsSingle(.fontSizeNormal)
-            ss = .superScriptNormal
+            superScript = .superScriptNormal
             mr = CSng(.moveRight)
             md = CSng(.moveDown)
             s2d = CSng(.shrink2Digits)
@@ -42,7 +42,7 @@ Partial Public Class MainForm
             boldNormal = .boldNormal
             superScriptLoc = .superScriptLoc
         End With
-        If ss Then
+        If superScript Then
             ' The stroke width is 0.2 × size ÷ 12 for superscript and 0.4 × size ÷ 12 otherwise. A
             ' 12 pt normal size gives 0.2 or 0.4.
             width = CSng(System.Math.Round(0.2F * fs / 12.0F, 2))
@@ -178,17 +178,17 @@ Partial Public Class MainForm
         Return False
     End Function
 
-    Friend Sub BatchInsertCircledNum(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean)
+    Friend Sub BatchInsertCircledNum(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean)
         ' Any selected cell sends the whole batch to cell mode; otherwise every paragraph in the
         ' selection is numbered.
         If IsTableCellSelected() Then
-            BatchInsertCircledNum4Cells(num, ss, noNum)
+            BatchInsertCircledNum4Cells(num, superScript, noNum)
         Else
-            BatchInsertCircledNum4Paras(num, ss, noNum)
+            BatchInsertCircledNum4Paras(num, superScript, noNum)
         End If
     End Sub
     '对所选中的单元格插入带圈的数字
-    Friend Sub BatchInsertCircledNum4Cells(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean)
+    Friend Sub BatchInsertCircledNum4Cells(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean)
         Dim msg As String
         Dim info As String
         Dim fontName As String = ""
@@ -218,7 +218,7 @@ Partial Public Class MainForm
                                      largeCircle, longCircle, doubleCircle, _
                                      fillTens, fillHundreds, boldCircle, boldNormal, _
                                      superScriptLoc)
-        If ss = True Then      '上标小圈，细线
+        If superScript = True Then      '上标小圈，细线
             width = CSng(System.Math.Round(0.2F * fontSize / 12.0F, 2))
         Else
             width = CSng(System.Math.Round(0.4F * fontSize / 12.0F, 2))
@@ -248,7 +248,7 @@ Partial Public Class MainForm
                 Else
                     rng.Collapse(Word.WdCollapseDirection.wdCollapseStart)
                 End If
-                DrawCircledNumber(CStr(num), fontName, width, ss, moveRight, moveDown, shrink2Digits, shrink3Digits, _
+                DrawCircledNumber(CStr(num), fontName, width, superScript, moveRight, moveDown, shrink2Digits, shrink3Digits, _
                                     shrinkCircle, color, color2, inverse, largeCircle, _
                                     longCircle, doubleCircle, fillTens, fillHundreds, rng, noNum, boldCircle, boldNormal, superScriptLoc)
                 ' This moves the start one character forward, past the first character of the
@@ -275,7 +275,7 @@ Partial Public Class MainForm
         ActivateWdObj2(wdObj)
     End Sub
     '对当前选定内容的所有段落插入带圈的数字
-    Friend Sub BatchInsertCircledNum4Paras(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean)
+    Friend Sub BatchInsertCircledNum4Paras(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean)
         Dim msg As String
         Dim info As String
         Dim fontName As String = ""
@@ -305,7 +305,7 @@ Partial Public Class MainForm
                                      largeCircle, longCircle, doubleCircle, _
                                      fillTens, fillHundreds, boldCircle, boldNormal, _
                                      superScriptLoc)
-        If ss = True Then      '上标小圈，细线
+        If superScript = True Then      '上标小圈，细线
             width = CSng(System.Math.Round(0.2F * fontSize / 12.0F, 2))
         Else
             width = CSng(System.Math.Round(0.4F * fontSize / 12.0F, 2))
@@ -344,7 +344,7 @@ Partial Public Class MainForm
                 Else
                     rng.Collapse(Word.WdCollapseDirection.wdCollapseStart)
                 End If
-                DrawCircledNumber(CStr(num), fontName, width, ss, moveRight, moveDown, shrink2Digits, shrink3Digits, _
+                DrawCircledNumber(CStr(num), fontName, width, superScript, moveRight, moveDown, shrink2Digits, shrink3Digits, _
                                     shrinkCircle, color, color2, _
                                     inverse, largeCircle, longCircle, _
                                     doubleCircle, fillTens, fillHundreds, rng, noNum, boldCircle, boldNormal, _
@@ -377,7 +377,7 @@ Partial Public Class MainForm
         ActivateWdObj2(wdObj)
     End Sub
 
-    Friend Sub InsertCircleSuperscriptWithSel(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean)
+    Friend Sub InsertCircleSuperscriptWithSel(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean)
         Dim oSel As Word.Selection = wdObj.Selection
         Dim oField As Word.Field
         Dim oRng As Word.Range
@@ -399,7 +399,7 @@ Partial Public Class MainForm
 
         ' The third argument is a Boolean, so this calls the overload that reads the template
         ' itself, not the one taking a Range.
-        InsertCircledNum(num, ss, noNum)
+        InsertCircledNum(num, superScript, noNum)
         oSel.MoveRight(Word.WdUnits.wdCharacter, 1)
         oSel.InsertXML(xmlCode)
         ' RemoveParaSign runs in Word only, never in WPS.
@@ -412,7 +412,7 @@ Partial Public Class MainForm
         oSel = Nothing
     End Sub
 
-    Friend Sub InsertCircledWithSel(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean)
+    Friend Sub InsertCircledWithSel(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean)
         Dim oSel As Word.Selection = wdObj.Selection
         Dim oField As Word.Field
         Dim xmlCode As String
@@ -427,7 +427,7 @@ Partial Public Class MainForm
         If wpsVersion Then
             oSel.MoveLeft(Word.WdUnits.wdCharacter, 3)    '光标定位到域结果起始处
 
-            InsertCircledNum(num, ss, noNum)
+            InsertCircledNum(num, superScript, noNum)
             oSel.MoveRight(Word.WdUnits.wdCharacter, 1)
             oSel.InsertXML(xmlCode)
 
@@ -437,7 +437,7 @@ Partial Public Class MainForm
             oSel.Delete(Word.WdUnits.wdCharacter, 1) '删除默认的"#"号
             oSel.MoveLeft(Word.WdUnits.wdCharacter, 2)    '光标定位到域结果起始处
 
-            InsertCircledNum(num, ss, noNum)
+            InsertCircledNum(num, superScript, noNum)
             oSel.MoveRight(Word.WdUnits.wdCharacter, 1)
             oSel.InsertXML(xmlCode)
             RemoveParaSign(oSel.Range)
@@ -466,7 +466,7 @@ Partial Public Class MainForm
         oSel = Nothing
     End Sub
 
-    Friend Sub InsertCircledNum(ByVal num As Integer, ByVal ss As Boolean, ByVal noNum As Boolean, _
+    Friend Sub InsertCircledNum(ByVal num As Integer, ByVal superScript As Boolean, ByVal noNum As Boolean, _
                                 Optional ByVal seqField As Boolean = False, Optional ByVal seqName As String = "")
         Dim isFootnote As Boolean
         Dim fontName As String = ""
@@ -513,7 +513,7 @@ Partial Public Class MainForm
 
         ' Width scales with font size and is rounded to two decimals. At 12 pt it is 0.2 for a
         ' superscript and 0.4 otherwise; at 9 pt the non-superscript width is 0.3.
-        If ss = True Then      '上标小圈，细线
+        If superScript = True Then      '上标小圈，细线
             width = CSng(System.Math.Round(0.2F * fontSize / 12.0F, 2))
         Else
             width = CSng(System.Math.Round(0.4F * fontSize / 12.0F, 2))
@@ -526,14 +526,14 @@ Partial Public Class MainForm
         ' after the field.
         If seqField Then AddSeqField(seqName)
         rng = sel.Range
-        DrawCircledNumber(CStr(num), fontName, width, ss, moveRight, moveDown, shrink2Digits, shrink3Digits, _
+        DrawCircledNumber(CStr(num), fontName, width, superScript, moveRight, moveDown, shrink2Digits, shrink3Digits, _
                             shrinkCircle, color, color2, inverse, largeCircle, _
                             longCircle, doubleCircle, fillTens, fillHundreds, rng, noNum, boldCircle, boldNormal, _
                             superScriptLoc)
         sel.MoveRight(Word.WdUnits.wdCharacter, 1)
         ' Centred baseline alignment is set only for non-superscript markers and applies to the
         ' whole paragraph under the selection.
-        If Not ss Then
+        If Not superScript Then
             sel.ParagraphFormat.BaseLineAlignment = Word.WdBaselineAlignment.wdBaselineAlignCenter
         End If
         sel = Nothing
