@@ -216,13 +216,11 @@ Public Class Mru
     ''' that saves.
     ''' </summary>
     Public Sub UpdateMruXmlFileRSHeadingNames(ByRef hns As List(Of String))
-        Dim node As XElement
         Dim hn As String
         With mruXElem.Element("RSHeadingNames")
             .RemoveNodes()
             For Each hn In hns
-                node = New XElement("HN", hn)
-                .Add(node)
+                .Add(New XElement("HN", hn))
             Next
         End With
     End Sub
@@ -231,13 +229,11 @@ Public Class Mru
     ''' UpdateMruXmlFile saves afterwards.
     ''' </summary>
     Private Sub UpdateMruXmlFileThesisTemplateSetups(ByRef thesisTemplateSetups As List(Of TemplateSetup))
-        Dim node As XElement
         Dim templateSetup As TemplateSetup
         With mruXElem.Element("ThesisTemplateSetups")
             .RemoveNodes()
             For Each templateSetup In thesisTemplateSetups
-                node = CreateXElem4ThesisTemplateSetup(templateSetup)
-                .Add(node)
+                .Add(CreateXElem4ThesisTemplateSetup(templateSetup))
             Next
         End With
     End Sub
@@ -386,10 +382,9 @@ Public Class Mru
     ''' where Directory.Parent is Nothing.
     ''' </summary>
     Private Function GetPrevMruXPath(mruXPath As String) As String
-        Dim chkFileInfo As New IO.FileInfo(mruXPath)
-        Dim tsBaseDir As String = chkFileInfo.Directory.Parent.FullName
-        Dim prevMruXPath As String = GetTheNewestDatFilePath(tsBaseDir)
-        Return prevMruXPath
+        Dim mruFileInfo As New IO.FileInfo(mruXPath)
+        Dim tsBaseDir As String = mruFileInfo.Directory.Parent.FullName
+        Return GetTheNewestDatFilePath(tsBaseDir)
     End Function
     ''' <summary>
     ''' Returns Nothing when no earlier settings file exists. Text from Decrypt is parsed first. If
@@ -426,7 +421,6 @@ Public Class Mru
         Dim thesisTemplateSetupsElem As XElement
         Dim templateSetupElem As XElement
         Dim userTScnt As Integer
-        Dim captionValue As String
         If MainForm.enVersion Then
             userTScnt = 2
         Else
@@ -436,8 +430,7 @@ Public Class Mru
         thesisTemplateSetupsElem = prevMru.Element("ThesisTemplateSetups")
         For Each templateSetupElem In thesisTemplateSetupsElem.Elements
             If idx >= userTScnt Then
-                captionValue = templateSetupElem.Attribute("Caption").Value
-                userTScaptions.Add(captionValue)
+                userTScaptions.Add(templateSetupElem.Attribute("Caption").Value)
             End If
             idx += 1
         Next
@@ -450,7 +443,6 @@ Public Class Mru
     Private Sub CreateXElem4Mru()
         Dim defaultSetup As New TemplateSetup
         Dim templateSetups As XElement
-        Dim node As XElement
         ' The setter of an element absent from this tree fails when called, unless an earlier file
         ' brought the element.
         mruXElem = New XElement("MRU", _
@@ -493,8 +485,7 @@ Public Class Mru
         'Add the default toSetup for build in template.
         templateSetups = mruXElem.Element("ThesisTemplateSetups")
         InitSetupVars4DegreeThesisScience(defaultSetup)
-        node = CreateXElem4ThesisTemplateSetup(defaultSetup)
-        templateSetups.Add(node)
+        templateSetups.Add(CreateXElem4ThesisTemplateSetup(defaultSetup))
     End Sub
     ''' <summary>
     ''' Copies the settings of an earlier install into the freshly built default tree. Elements are
@@ -676,22 +667,18 @@ Public Class Mru
     ''' Produces the same shape as CreateXElem4ThesisTemplateSetup.
     ''' </summary>
     Friend Function CreateXElem4LayoutExport(ByRef ttSetup As TemplateSetup) As XElement
-        Dim thisNode As XElement
-        thisNode = New XElement("TemplateSetup", _
+        Return New XElement("TemplateSetup", _
                                 New XAttribute("Caption", ttSetup.caption), _
                                 CreateXElem4ThesisFootNotes(ttSetup.thesisFootNotes))
-        Return thisNode
     End Function
     ''' <summary>
     ''' The element names written here and in the helpers below form the file format. Renaming one
     ''' stops InitMruXElemWithPrevRecur from matching the earlier value.
     ''' </summary>
     Private Function CreateXElem4ThesisTemplateSetup(ByRef ttSetup As TemplateSetup) As XElement
-        Dim thisNode As XElement
-        thisNode = New XElement("TemplateSetup", _
+        Return New XElement("TemplateSetup", _
                                 New XAttribute("Caption", ttSetup.caption), _
                                 CreateXElem4ThesisFootNotes(ttSetup.thesisFootNotes))
-        Return thisNode
     End Function
     Private Function CreateXElem4StyleSetupHeading(XElemName As String, ByRef styleSetupHeading As ThesisHeadingStyle) As XElement
         With styleSetupHeading
