@@ -61,12 +61,12 @@ Public Class CircledNumInsForm
         nudNumber.Focus()
     End Sub
     Private Sub IncreNum()
-        Dim index As Integer = Convert.ToInt32(nudNumber.Value)
+        Dim num As Integer = Convert.ToInt32(nudNumber.Value)
         ' The 999 cap matches nudNumber.Maximum. Setting Value above Maximum throws, so the number
         ' stays at 999 once it reaches the top.
-        If index < 999 Then
-            index += 1
-            nudNumber.Value = Decimal.Parse(index.ToString)
+        If num < 999 Then
+            num += 1
+            nudNumber.Value = Decimal.Parse(num.ToString)
         End If
     End Sub
 
@@ -102,31 +102,31 @@ Public Class CircledNumInsForm
         If Not TAD.mf.IsWdObjActive Then
             Exit Sub
         End If
-        Dim sn As Integer = Convert.ToInt32(nudNumber.Value)
+        Dim num As Integer = Convert.ToInt32(nudNumber.Value)
         ' An invalid number aborts before anything is inserted, so auto-increment is also skipped.
-        If Not TAD.mf.CheckValid4CircledNumInsertion(sn) Then
+        If Not TAD.mf.CheckValid4CircledNumInsertion(num) Then
             Exit Sub
         End If
 
         Dim bSup As Boolean = chkSuperScript.Checked
-        Dim nor As Boolean = chkNoNum.Checked
-        Dim sqe As Boolean = chkSeqField.Checked
-        Dim sna As String = txtSeqName.Text.Trim  ' SeqName
+        Dim noNum As Boolean = chkNoNum.Checked
+        Dim seqField As Boolean = chkSeqField.Checked
+        Dim seqName As String = txtSeqName.Text.Trim  ' SeqName
 
         ' Order matters. A multi-paragraph selection is checked first, then a collapsed cursor,
         ' and any other selection gets the circle wrapped around it. Only the cursor case uses the
         ' seq-field settings and auto-increment.
         With TAD.mf
             If .IsMultiParasSelected Then
-                .BatchInsertCircledNumWrapper(sn, bSup, nor)
+                .BatchInsertCircledNumWrapper(num, bSup, noNum)
             ElseIf .IsSelCollapsed Then
                 ' Cursor point insertion
-                .InsertCircledNumWrapper(sn, bSup, nor, sqe, sna)
+                .InsertCircledNumWrapper(num, bSup, noNum, seqField, seqName)
                 If chkAutoIncre.Checked Then
                     IncreNum()
                 End If
             Else
-                .InsertCircleWithSelWrapper(sn, bSup, True)
+                .InsertCircleWithSelWrapper(num, bSup, True)
             End If
         End With
     End Sub
@@ -237,9 +237,9 @@ Public Class CircledNumInsForm
     End Sub
 
     Private Sub btnInsertFootnote_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInsertFootnote.Click
-        Dim sn As Integer = Convert.ToInt32(nudNumber.Value)
+        Dim num As Integer = Convert.ToInt32(nudNumber.Value)
 
-        TAD.mf.CommitInsertFootNote(sn)
+        TAD.mf.CommitInsertFootNote(num)
         ' Auto-increment runs after the note is committed, so the next click uses the following
         ' number.
         If chkAutoIncre.Checked Then
@@ -248,9 +248,9 @@ Public Class CircledNumInsForm
     End Sub
 
     Private Sub btnInsertEndnote_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInsertEndnote.Click
-        Dim sn As Integer = Convert.ToInt32(nudNumber.Value)
+        Dim num As Integer = Convert.ToInt32(nudNumber.Value)
 
-        TAD.mf.CommitInsertEndNote(sn)
+        TAD.mf.CommitInsertEndNote(num)
         If chkAutoIncre.Checked Then
             IncreNum()
         End If

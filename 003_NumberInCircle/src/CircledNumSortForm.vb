@@ -37,11 +37,11 @@ Public Class CircledNumSortForm
     End Sub
     Private Sub LoadCombos()
         Dim document, section, selection As Object
-        Dim f As Object
-        f = IIf(Me.fnSort, My.Resources.TadStrings.txtFootNote, My.Resources.TadStrings.txtEndNote)
-        document = My.Resources.TadStrings.txtDocument & f
-        section = My.Resources.TadStrings.txtSection & f
-        selection = My.Resources.TadStrings.txtSelected & f
+        Dim noteName As Object
+        noteName = IIf(Me.fnSort, My.Resources.TadStrings.txtFootNote, My.Resources.TadStrings.txtEndNote)
+        document = My.Resources.TadStrings.txtDocument & noteName
+        section = My.Resources.TadStrings.txtSection & noteName
+        selection = My.Resources.TadStrings.txtSelected & noteName
         With Me.cboSortRangeType.Items
             .AddRange(New Object() {document, section, selection})
         End With
