@@ -50,40 +50,40 @@ Public Class RegistrationTrialForm
     End Sub
 
     Private Sub UpdateTooltip4TotalPrice()
-        Dim measure As String
-        Dim noStr As String
+        Dim tipText As String
+        Dim invoiceTitle As String
         Dim supportPeriod As String
 
         Dim totalPrice As String = GetTotalPrice()
         supportPeriod = GetSupportPeriod()
 
         If rdoPersonal.Checked Then
-            noStr = "抬头为个人姓名的"
+            invoiceTitle = "抬头为个人姓名的"
         Else
-            noStr = "抬头为企业名称的"
+            invoiceTitle = "抬头为企业名称的"
         End If
 
         ' VB compares the string numerically here. For example, one month for 1 user is 19, which
         ' gets no support or invoice text. The same for 3 users is 57, which includes it.
         If totalPrice > 40 Then
-            measure = "售价 ¥" & totalPrice & "，含" & supportPeriod & "售后和升级，提供" & noStr & "电子发票；" & vbCrLf & "单击后打开支付页面，支付后即可注册。"
+            tipText = "售价 ¥" & totalPrice & "，含" & supportPeriod & "售后和升级，提供" & invoiceTitle & "电子发票；" & vbCrLf & "单击后打开支付页面，支付后即可注册。"
         Else
-            measure = "售价 ¥" & totalPrice & "，不含售后和升级，，不提供电子发票；" & vbCrLf & "单击后打开支付页面，支付后即可注册。"
+            tipText = "售价 ¥" & totalPrice & "，不含售后和升级，，不提供电子发票；" & vbCrLf & "单击后打开支付页面，支付后即可注册。"
         End If
 
-        ToolTip1.SetToolTip(btnGetRC, measure)
+        ToolTip1.SetToolTip(btnGetRC, tipText)
     End Sub
 
     Private Sub UpdateTooltip4TotalPriceEn()
 
         Dim totalPrice As String
-        Dim measure As String
+        Dim tipText As String
 
         totalPrice = GetTotalPriceEn()
 
-        measure = "Price $" & totalPrice & vbCrLf & "Click to open the order page."
+        tipText = "Price $" & totalPrice & vbCrLf & "Click to open the order page."
 
-        ToolTip1.SetToolTip(btnGetRC, measure)
+        ToolTip1.SetToolTip(btnGetRC, tipText)
     End Sub
 
     Private Function GetSupportPeriod() As String
@@ -678,15 +678,15 @@ Public Class RegistrationTrialForm
     End Sub
 
     Private Function GetEmailHead(ByVal txt As String)
-        Dim txtLen As Integer
+        Dim atPos As Integer
 
         ' This returns the text before the first "@", or the whole text if there is none.
-        txtLen = txt.IndexOf("@")
-        If txtLen = -1 Then
+        atPos = txt.IndexOf("@")
+        If atPos = -1 Then
             Return txt
         End If
 
-        Return txt.Substring(0, txtLen)
+        Return txt.Substring(0, atPos)
     End Function
 
     Private Sub ModifyRC(ctr As Control)
@@ -1154,11 +1154,8 @@ Public Class RegistrationTrialForm
     End Sub
 
     Private Sub cboEmailTC_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles cboEmailTC.MouseWheel, cboEmailRC.MouseWheel
-        Dim e1 As HandledMouseEventArgs
-
         ' The wheel is marked handled so it cannot change the selected e-mail.
-        e1 = CType(e, HandledMouseEventArgs)
-        e1.Handled = True
+        CType(e, HandledMouseEventArgs).Handled = True
     End Sub
 
     Private Sub Timer1_Tick(sender As System.Object, e As System.EventArgs) Handles Timer1.Tick
