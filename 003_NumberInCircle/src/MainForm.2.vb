@@ -219,12 +219,12 @@ Partial Public Class MainForm
     Private MDLLHookProcDelegate As LowLevelMouseHookProc = New LowLevelMouseHookProc(AddressOf MouseProc)
     Private Function MouseProc(nCode As Integer, wParam As Integer, ByRef lParam As MSLLHOOKSTRUCT) As Integer
         ' Notice the explict ByRef in the above function declaration. This parameter is passed by Reference
-        If nCode <> 0 Then
+        If nCode <> HC_ACTION Then
             Return CallNextHookEx(MHHookID, nCode, wParam, lParam)
         End If
         '
         Select Case wParam
-            Case &H20A, &H20E   ' 鼠标滚动  522, 526
+            Case WM_MOUSEWHEEL, WM_MOUSEHWHEEL   ' 鼠标滚动  522, 526
                 If QuickScrollDoc Then  ' MainForm.QuickScrollDoc, 卷滚文档快速翻页
                     If wpsVersion Then
                         If (Control.ModifierKeys And (Keys.Shift Or Keys.Alt)) = (Keys.Shift Or Keys.Alt) Then
@@ -247,7 +247,7 @@ Partial Public Class MainForm
         Return CallNextHookEx(MHHookID, nCode, wParam, lParam)
     End Function
     Private Sub TadScroll(ByRef lParam As MSLLHOOKSTRUCT, ByVal largeScroll As Boolean)
-        Dim mouseData As Integer = CInt(lParam.mouseData >> 16)
+        Dim mouseData As Integer = lParam.mouseData >> 16
         If largeScroll Then
             RaiseEvent TadScrollDocByLarge(Me, New MouseEventArgs(MouseButtons.Middle, 0, lParam.pt.x, lParam.pt.y, mouseData))
         Else
