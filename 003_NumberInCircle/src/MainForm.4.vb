@@ -176,14 +176,12 @@ Partial Public Class MainForm
         ' "C:\A\vstor_redist.exe". mruDir must be set and must not be a drive root, or GetParent
         ' returns Nothing.
         Dim parentDir As String = Directory.GetParent(mruDir).FullName
-        Dim instPath As String = Path.Combine(parentDir, "vstor_redist.exe")
-        Return instPath
+        Return Path.Combine(parentDir, "vstor_redist.exe")
     End Function
 
     Private Function GetUpdaterPath() As String
         Dim parentDir As String = Directory.GetParent(mruDir).FullName
-        Dim exePath As String = Path.Combine(parentDir, "updater.exe")
-        Return exePath
+        Return Path.Combine(parentDir, "updater.exe")
     End Function
 
     ''' <summary>
@@ -340,9 +338,9 @@ Partial Public Class MainForm
 
         '4. 添加到映射表
         'Setup the mapping table for font name and size
-        dicModifier.Add("Alt", 1)
-        dicModifier.Add("Ctrl", 2)
-        dicModifier.Add("Shift", 4)
+        dicModifier.Add("Alt", MOD_ALT)
+        dicModifier.Add("Ctrl", MOD_CONTROL)
+        dicModifier.Add("Shift", MOD_SHIFT)
         ' Key, type DVK
         Dim fontSize As String() = Nothing,
             arrKey As String() = Nothing, arrKeyCode As UShort() = Nothing
