@@ -109,8 +109,8 @@ Partial Public Class MainForm
                 Return True
             Catch ex As Exception
                 If showMsg Then
-                    Dim tmp As Object = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
-                    TadShowMsg(ex.Message, CStr(tmp), MessageBoxButtons.OK, MessageBoxIcon.Exclamation, Nothing)
+                    Dim caption As Object = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+                    TadShowMsg(ex.Message, CStr(caption), MessageBoxButtons.OK, MessageBoxIcon.Exclamation, Nothing)
                 End If
 
                 Return False
@@ -352,11 +352,10 @@ Partial Public Class MainForm
     Private Function GetHeadingNumFormatForLvlN(ByVal ttSetup As ModTypeDef.TemplateSetup, ByVal lvlNzb As Integer) As String
 
         Dim i As Integer
-        Dim modiLeft As String, ntmpFmt As String, modiRight As String
-        Dim realFmt As String
+        Dim modiLeft As String, numFmt As String, modiRight As String
         Dim hdStyle(8) As ModTypeDef.ThesisHeadingStyle '0->8 for heading 1->9
 
-        ntmpFmt = ""
+        numFmt = ""
         hdStyle(0) = ttSetup.heading1Style : hdStyle(1) = ttSetup.heading2Style
         hdStyle(2) = ttSetup.heading3Style : hdStyle(3) = ttSetup.heading4Style
         hdStyle(4) = ttSetup.heading5Style : hdStyle(5) = ttSetup.heading6Style
@@ -371,25 +370,24 @@ Partial Public Class MainForm
                     If (lvlNzb > 1 AndAlso i < lvlNzb - 1 AndAlso hdStyle(i + 1).dispOnlySelf) Then
                         Continue For
                     End If
-                    realFmt = modiLeft & "%" & (i + 1) & modiRight
-                    ntmpFmt = ntmpFmt & realFmt
+                    numFmt = numFmt & modiLeft & "%" & (i + 1) & modiRight
 
                 Else ' i = lvlNzb {the current lvlNzb}
                     modiLeft = RetrieveModi(hdStyle(i).leftModi)
                     modiRight = RetrieveModi(hdStyle(i).rightModi)
 
-                    ntmpFmt = ntmpFmt & modiLeft & "%" & (i + 1) & modiRight
+                    numFmt = numFmt & modiLeft & "%" & (i + 1) & modiRight
 
                 End If
             Next
         Else
             modiLeft = RetrieveModi(hdStyle(lvlNzb).leftModi)
             modiRight = RetrieveModi(hdStyle(lvlNzb).rightModi)
-            ntmpFmt = modiLeft & "%" & (lvlNzb + 1) & modiRight
+            numFmt = modiLeft & "%" & (lvlNzb + 1) & modiRight
 
         End If
 
-        Return ntmpFmt
+        Return numFmt
     End Function
 
     Private Function GetHeadingNumStyle(ByVal numStyle As Integer, ByVal numLegal As Boolean) As Word.WdListNumberStyle
@@ -427,20 +425,18 @@ Partial Public Class MainForm
     Friend Function GetScreenScale2() As Single
         Dim g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
         Dim desktop As IntPtr = g.GetHdc
-        Dim LogicalScreenHeight As Integer = GetDeviceCaps(desktop, DeviceCap.DESKTOPVERTRES)
+        Dim physicalScreenHeight As Integer = GetDeviceCaps(desktop, DeviceCap.DESKTOPVERTRES)
         g.ReleaseHdc(desktop)
         g.Dispose()
-        Dim PhysicalScreenHeight As Integer = Screen.PrimaryScreen.Bounds.Height
-        Dim ratio As Single
-        ratio = CSng(LogicalScreenHeight / PhysicalScreenHeight)
+        Dim logicalScreenHeight As Integer = Screen.PrimaryScreen.Bounds.Height
 
-        Return ratio ': 1.5 (150%) 1.25 (125%) 1.0 (100%)
+        Return CSng(physicalScreenHeight / logicalScreenHeight) ': 1.5 (150%) 1.25 (125%) 1.0 (100%)
     End Function
     Private Function GetScreenScale() As Single
 
         Using graphic As Graphics = Graphics.FromHwnd(IntPtr.Zero)
 
-            Return CSng(graphic.DpiX / 96)  '96 pixels per logical inch
+            Return graphic.DpiX / 96  '96 pixels per logical inch
         End Using
     End Function
 
@@ -448,9 +444,7 @@ Partial Public Class MainForm
         Dim thisW As Integer = CInt(w * scaleDpi)
         Dim thisH As Integer = CInt(h * scaleDpi)
 
-        Dim thSz As New Size(thisW, thisH)
-
-        Return thSz
+        Return New Size(thisW, thisH)
     End Function
     Private Sub tsmiVideos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiVideos.Click
         Try
@@ -460,8 +454,8 @@ Partial Public Class MainForm
                 System.Diagnostics.Process.Start("https://www.addinvendor.example/prod_nic/ch/videos/tutorials.html")
             End If
         Catch ex As Exception
-            Dim tmp As Object = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
-            TadShowMsg(ex.Message, CStr(tmp), MessageBoxButtons.OK, MessageBoxIcon.Error, Me)
+            Dim caption As Object = IIf(wpsVersion, My.Resources.TadStrings.msgExceptionWPS, My.Resources.TadStrings.msgExceptionWord)
+            TadShowMsg(ex.Message, CStr(caption), MessageBoxButtons.OK, MessageBoxIcon.Error, Me)
         End Try
 
     End Sub
@@ -470,11 +464,11 @@ Partial Public Class MainForm
         Dim helpDocName As String
         helpDocName = If(enVersion, "\NIC_en_Help.pdf", "\NIC_Help.pdf")
 
-        Dim strMsgFilepath As String = curDir & helpDocName
-        If System.IO.File.Exists(strMsgFilepath) Then
-            Call Process.Start(strMsgFilepath)
+        Dim helpDocPath As String = curDir & helpDocName
+        If System.IO.File.Exists(helpDocPath) Then
+            Call Process.Start(helpDocPath)
         Else
-            TadShowMsg(My.Resources.TadStrings.msgFailed2FineHelpDoc & vbCrLf & strMsgFilepath, _
+            TadShowMsg(My.Resources.TadStrings.msgFailed2FineHelpDoc & vbCrLf & helpDocPath, _
                        My.Resources.TadStrings.msgInfoWord, MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End If
 
