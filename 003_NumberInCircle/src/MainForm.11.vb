@@ -14,25 +14,25 @@ Partial Public Class MainForm
     ''' failure, so a later call tries again.
     ''' </summary>
     Private Sub InstallMouseHook()
-        If MHHookID = IntPtr.Zero Then
+        If mouseHookId = IntPtr.Zero Then
             With Diagnostics.Process.GetCurrentProcess
                 ' Low-level hooks take the current process's module handle and thread id 0.
-                ' MDLLHookProcDelegate must stay referenced for as long as the hook is installed,
+                ' mouseHookProcDelegate must stay referenced for as long as the hook is installed,
                 ' or the callback can be collected.
-                MHHookID = SetWindowsHookEx(WH_MOUSE_LL, MDLLHookProcDelegate, GetModuleHandle(.MainModule.ModuleName), 0)
+                mouseHookId = SetWindowsHookEx(WH_MOUSE_LL, mouseHookProcDelegate, GetModuleHandle(.MainModule.ModuleName), 0)
             End With
-            If MHHookID = IntPtr.Zero Then
+            If mouseHookId = IntPtr.Zero Then
                 TadShowMsg(My.Resources.TadStrings.msgFailed2CreateMouseHook, My.Resources.TadStrings.msgException, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
     End Sub
 
     Private Sub UninstallMouseHook()
-        If MHHookID <> IntPtr.Zero Then
+        If mouseHookId <> IntPtr.Zero Then
             ' Reset to zero after unhooking so InstallMouseHook can install again and a second
             ' uninstall does nothing.
-            UnhookWindowsHookEx(MHHookID)
-            MHHookID = IntPtr.Zero
+            UnhookWindowsHookEx(mouseHookId)
+            mouseHookId = IntPtr.Zero
         End If
     End Sub
 

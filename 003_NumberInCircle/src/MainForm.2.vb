@@ -215,12 +215,12 @@ Partial Public Class MainForm
     '*** Version:1.0.2.x ***-*** Begin ***-========================================
     ' 卷滚文档
     ' 全局鼠标钩子，检测鼠标滚轮事件
-    Private MHHookID As IntPtr = IntPtr.Zero
-    Private MDLLHookProcDelegate As LowLevelMouseHookProc = New LowLevelMouseHookProc(AddressOf MouseProc)
+    Private mouseHookId As IntPtr = IntPtr.Zero
+    Private mouseHookProcDelegate As LowLevelMouseHookProc = New LowLevelMouseHookProc(AddressOf MouseProc)
     Private Function MouseProc(nCode As Integer, wParam As Integer, ByRef lParam As MSLLHOOKSTRUCT) As Integer
         ' Notice the explict ByRef in the above function declaration. This parameter is passed by Reference
         If nCode <> HC_ACTION Then
-            Return CallNextHookEx(MHHookID, nCode, wParam, lParam)
+            Return CallNextHookEx(mouseHookId, nCode, wParam, lParam)
         End If
         '
         Select Case wParam
@@ -244,7 +244,7 @@ Partial Public Class MainForm
                     End If
                 End If
         End Select
-        Return CallNextHookEx(MHHookID, nCode, wParam, lParam)
+        Return CallNextHookEx(mouseHookId, nCode, wParam, lParam)
     End Function
     Private Sub TadScroll(ByRef lParam As MSLLHOOKSTRUCT, ByVal largeScroll As Boolean)
         Dim mouseData As Integer = lParam.mouseData >> 16
